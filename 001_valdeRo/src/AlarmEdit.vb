@@ -245,7 +245,7 @@ Public Class AlarmEdit
       Case 5 : msg = str.err_InvalidVolume
     End Select
     nt.StandardDialogs.MsgBox.Show(msg, nt.StandardDialogs.MsgBox.enButtons.OK, _
-                nt.StandardDialogs.MsgBox.enDefaultBt.First, _
+                nt.StandardDialogs.MsgBox.enDefaultBt.BtOK, _
                 AddressOf MB_done)
   End Sub
 

@@ -20,6 +20,7 @@ Partial Public Class Alarms
         str = New Alarms_Strings
 
         AppManager = New nt.AppManager(Me)
+        AppManager.AddMenuItem(Text, nt.AppManager.MenuSection.Apps, 1000)
 
         FormReader = New nt.FormReader(Me, True)
         With FormReader
@@ -163,7 +164,7 @@ Partial Public Class Alarms
         Next
         If alarms <> "" Then
             AlarmMessageCurrentlyShown = True
-            nt.FormReader.UnobtrusiveMessage.Show(alarms, nt.StandardDialogs.MsgBox.enHintType.button, 0, AddressOf OnMsgBox_done, False)
+            nt.FormReader.UnobtrusiveMessage.Show(alarms, nt.StandardDialogs.MsgBox.enHintType.alarm, 0, AddressOf OnMsgBox_done, False)
             ShowAlarmMessages = True
         Else
             ShowAlarmMessages = False

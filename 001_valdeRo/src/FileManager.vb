@@ -370,7 +370,7 @@ Public Class FileManager
             Dim writeprotected As Boolean
             writeprotected = fp.IsProtected
             If writeprotected And renameOnly = True Then
-                MsgBox.ShowMessage(nt.Strings.General.Msg_StorageMediaIsWriteprotected, MsgBox.enMessageType.information)
+                MsgBox.ShowMessage(nt.Strings.General.Msg_StorageMediaIsWriteprotected, MsgBox.enMessageType.hint)
                 Exit Sub
             End If
 
@@ -386,7 +386,7 @@ Public Class FileManager
     Private DeleteList As New ArrayList
     Private Sub DoDelete()
         If IsWriteProtected(FL_ifc.actualpath) Then
-            MsgBox.ShowMessage(nt.Strings.General.Msg_StorageMediaIsWriteprotected, MsgBox.enMessageType.information)
+            MsgBox.ShowMessage(nt.Strings.General.Msg_StorageMediaIsWriteprotected, MsgBox.enMessageType.hint)
             Exit Sub
         End If
 
@@ -402,7 +402,7 @@ Public Class FileManager
             Dim fp As clsFileProps = FL_ifc.SelectedItem
             If fp.isVirtualItem AndAlso fp.vi.IsRoot Then
                 Dim msgtext As String = str.Msg_FTPAskDeleteAccount.Replace("_FTP_ACCOUNT_", fp.vi.accountName)
-                MsgBox.Show(msgtext, MsgBox.enButtons.YesNo, MsgBox.enDefaultBt.Button1, AddressOf frmAskDelFTP_done)
+                MsgBox.Show(msgtext, MsgBox.enButtons.YesNo, MsgBox.enDefaultBt.BtYes, AddressOf frmAskDelFTP_done)
                 Exit Sub
             End If
         End If
@@ -414,7 +414,7 @@ Public Class FileManager
             Dim msgtext As String = str.MsgBoxAskDeleteReadonly
             msgtext = msgtext.Replace("_FILES_", cntFiles.ToString).Replace("_DIRS_", cntDirs.ToString).Replace("_BYTES_", totalSize.ToString)
             msgtext = msgtext.Replace("_READONLY_", cntReadonly.ToString)
-            MsgBox.Show(msgtext, MsgBox.enButtons.YesNo, MsgBox.enDefaultBt.Button1, AddressOf frmAskDeleteReadonly_done)
+            MsgBox.Show(msgtext, MsgBox.enButtons.YesNo, MsgBox.enDefaultBt.BtYes, AddressOf frmAskDeleteReadonly_done)
         Else
             ' Virtual items are deleted without a confirmation prompt.
             If IsVirtual(DeleteList) Then
@@ -423,7 +423,7 @@ Public Class FileManager
                 If DeleteList.Count > 0 Then 'else restore marked items
                     Dim msgtext As String = str.MsgBoxAskDelete
                     msgtext = msgtext.Replace("_FILES_", cntFiles.ToString).Replace("_DIRS_", cntDirs.ToString).Replace("_BYTES_", totalSize.ToString)
-                    MsgBox.Show(msgtext, MsgBox.enButtons.YesNo, MsgBox.enDefaultBt.Button1, AddressOf frmAskDelete_done)
+                    MsgBox.Show(msgtext, MsgBox.enButtons.YesNo, MsgBox.enDefaultBt.BtYes, AddressOf frmAskDelete_done)
                 End If
             End If
         End If
@@ -637,7 +637,7 @@ Public Class FileManager
         Dim cnt As Integer
         ' set_marking returns the count shown in the hint.
         cnt = FL_ifc.set_marking(clsFileListBox.enItemGroup.all, True)
-        MsgBox.ShowHint(str.MsgXObjectsMarked.Replace("_X_", cnt.ToString), MsgBox.enHintType.information)
+        MsgBox.ShowHint(str.MsgXObjectsMarked.Replace("_X_", cnt.ToString), MsgBox.enHintType.hint)
     End Sub
 
     Private Sub DoInvertMarking()
@@ -647,21 +647,21 @@ Public Class FileManager
     Private Sub DoCut()
         ' The current folder is the source of a cut, so it must be writable.
         If IsWriteProtected(FL_ifc.actualpath) Then
-            MsgBox.ShowMessage(nt.Strings.General.Msg_StorageMediaIsWriteprotected, MsgBox.enMessageType.information)
+            MsgBox.ShowMessage(nt.Strings.General.Msg_StorageMediaIsWriteprotected, MsgBox.enMessageType.hint)
             Exit Sub
         End If
 
         fill_CutCopyList(False)
         lastcmdCOPY = False
         Dim msgtxt As String = str.MsgItemsPreparedForCutting.Replace("_X_", CutCopyList.Count.ToString)
-        MsgBox.ShowHint(msgtxt, MsgBox.enHintType.information)
+        MsgBox.ShowHint(msgtxt, MsgBox.enHintType.hint)
     End Sub
 
     Private Sub DoCopy()
         fill_CutCopyList(True)
         lastcmdCOPY = True
         Dim msgtxt As String = str.MsgItemsPreparedForCopying.Replace("_X_", CutCopyList.Count.ToString)
-        MsgBox.ShowHint(msgtxt, MsgBox.enHintType.information)
+        MsgBox.ShowHint(msgtxt, MsgBox.enHintType.hint)
     End Sub
 
     ''' <summary>
@@ -679,10 +679,10 @@ Public Class FileManager
             DoPaste_FTP()
 
         ElseIf IsWriteProtected(FL_ifc.actualpath) Then
-            MsgBox.ShowMessage(nt.Strings.General.Msg_StorageMediaIsWriteprotected, MsgBox.enMessageType.information)
+            MsgBox.ShowMessage(nt.Strings.General.Msg_StorageMediaIsWriteprotected, MsgBox.enMessageType.hint)
 
         ElseIf CutCopyList_IsPathInsideFolder(FL_ifc.actualpath) Then
-            MsgBox.ShowMessage(str.MsgCannotCopyFolderIntoItself, MsgBox.enMessageType.information)
+            MsgBox.ShowMessage(str.MsgCannotCopyFolderIntoItself, MsgBox.enMessageType.hint)
 
         Else
             Audio.BusyBeep_Start(Threading.ThreadPriority.Highest, "Progress.wav", False)
@@ -700,17 +700,17 @@ Public Class FileManager
     ''' </summary>
     Private Sub DoPaste_FTP()
         If FL_ifc.ParentFolder_IsVirtual AndAlso IsVirtual(CutCopyList) Then
-            MsgBox.ShowMessage(str.Msg_FTPCannotCopy, MsgBox.enMessageType.information)
+            MsgBox.ShowMessage(str.Msg_FTPCannotCopy, MsgBox.enMessageType.hint)
 
         ElseIf FL_ifc.ParentFolder_IsVirtual Then
             If IsZipItem(CutCopyList) Then
-                MsgBox.ShowMessage(str.Msg_FTPCannotUploadZipItem, MsgBox.enMessageType.information)
+                MsgBox.ShowMessage(str.Msg_FTPCannotUploadZipItem, MsgBox.enMessageType.hint)
             Else
                 FL_ifc.FTP_upload(CutCopyList)
             End If
 
         ElseIf IsWriteProtected(FL_ifc.actualpath) Then
-            MsgBox.ShowMessage(nt.Strings.General.Msg_StorageMediaIsWriteprotected, MsgBox.enMessageType.information)
+            MsgBox.ShowMessage(nt.Strings.General.Msg_StorageMediaIsWriteprotected, MsgBox.enMessageType.hint)
 
         Else
             FL_ifc.FTP_Download(CutCopyList)
@@ -1032,7 +1032,7 @@ Public Class FileManager
             Audio.BusyBeep_Stop(False)
 
             Dim msgtxt As String = str.MsgItemsPasted.Replace("_X_", PasteCount.ToString)
-            MsgBox.ShowHint(msgtxt, MsgBox.enHintType.information)
+            MsgBox.ShowHint(msgtxt, MsgBox.enHintType.hint)
             Exit Sub
         End If
 
@@ -1087,7 +1087,7 @@ Public Class FileManager
                 ' The beep stops while the question is shown; frmAskOverwrite_done restarts it
                 ' unless the answer is Cancel.
                 Audio.BusyBeep_Stop(False)
-                MsgBox.Show(str.MsgBoxAskOverwriteFile.Replace("_FILENAME_", fullname), MsgBox.enButtons.YesNoCancel, MsgBox.enDefaultBt.Button1, AddressOf frmAskOverwrite_done)
+                MsgBox.Show(str.MsgBoxAskOverwriteFile.Replace("_FILENAME_", fullname), MsgBox.enButtons.YesNoCancel, MsgBox.enDefaultBt.BtYes, AddressOf frmAskOverwrite_done)
             ElseIf overwrite_all_files = True And overwrite_protected_files = True Then
                 Try
                     ClearProtection(fullname)
@@ -1103,7 +1103,7 @@ Public Class FileManager
                 lastFullname = fullname
                 lastFp = fp
                 Audio.BusyBeep_Stop(False)
-                MsgBox.Show(str.MsgBoxAskOverwriteProtectedFile.Replace("_FILENAME_", fullname), MsgBox.enButtons.YesNoCancel, MsgBox.enDefaultBt.Button1, AddressOf frmAskOverwrite_done)
+                MsgBox.Show(str.MsgBoxAskOverwriteProtectedFile.Replace("_FILENAME_", fullname), MsgBox.enButtons.YesNoCancel, MsgBox.enDefaultBt.BtYes, AddressOf frmAskOverwrite_done)
             End If
 
         Else
@@ -1268,7 +1268,7 @@ Public Class FileManager
                 lastFullname = fullname
                 lastFp = fp
                 Audio.BusyBeep_Stop(False)
-                MsgBox.Show(str.MsgBoxAskOverwriteFolder.Replace("_FOLDERNAME_", fullname), MsgBox.enButtons.YesNoCancel, MsgBox.enDefaultBt.Button1, AddressOf frmAskOverwrite_done)
+                MsgBox.Show(str.MsgBoxAskOverwriteFolder.Replace("_FOLDERNAME_", fullname), MsgBox.enButtons.YesNoCancel, MsgBox.enDefaultBt.BtYes, AddressOf frmAskOverwrite_done)
             End If
 
         Else
@@ -1770,7 +1770,7 @@ Public Class FileManager
             .CurrentIndex = index
             .password = Password
         End With
-        MsgBox.Show(str.MsgBoxAskOverwriteFile.Replace("_FILENAME_", FileName), MsgBox.enButtons.YesNoCancel, MsgBox.enDefaultBt.Button1, AddressOf AskOverwriteUnzipAsync_done)
+        MsgBox.Show(str.MsgBoxAskOverwriteFile.Replace("_FILENAME_", FileName), MsgBox.enButtons.YesNoCancel, MsgBox.enDefaultBt.BtYes, AddressOf AskOverwriteUnzipAsync_done)
     End Sub
 
 #End Region
@@ -1854,7 +1854,7 @@ Public Class FileManager
             If p2 <> CStr(IO.Path.DirectorySeparatorChar) Then p2 = p2 + CStr(IO.Path.DirectorySeparatorChar)
             If IsWriteProtected(p2) Then
                 'write protection test
-                MsgBox.ShowMessage(nt.Strings.General.Msg_StorageMediaIsWriteprotected, MsgBox.enMessageType.information)
+                MsgBox.ShowMessage(nt.Strings.General.Msg_StorageMediaIsWriteprotected, MsgBox.enMessageType.hint)
             Else
                 StartUnzip(Zipfile, fullname, "")
             End If
@@ -1918,7 +1918,7 @@ Public Class FileManager
 
             If IsWriteProtected(p2) Then
                 'write protection test
-                MsgBox.ShowMessage(nt.Strings.General.Msg_StorageMediaIsWriteprotected, MsgBox.enMessageType.information)
+                MsgBox.ShowMessage(nt.Strings.General.Msg_StorageMediaIsWriteprotected, MsgBox.enMessageType.hint)
             ElseIf IO.File.Exists(fullname) Then
                 'ask user to overwrite file
                 With AskOverwriteAsyncDlgData
@@ -1926,7 +1926,7 @@ Public Class FileManager
                     .password = Password
                 End With
                 ' The overwrite prompt defaults to the second button.
-                MsgBox.Show(str.MsgBoxAskOverwriteFile.Replace("_FILENAME_", fullname), MsgBox.enButtons.OkCancel, MsgBox.enDefaultBt.Button2, AddressOf AskOverwriteZipAsync_done)
+                MsgBox.Show(str.MsgBoxAskOverwriteFile.Replace("_FILENAME_", fullname), MsgBox.enButtons.OkCancel, MsgBox.enDefaultBt.BtCancel, AddressOf AskOverwriteZipAsync_done)
             Else
                 Dim fp As clsFileProps = CType(FileList.SelectedItem, clsFileProps)
                 StartZip(fp, fullname, Password)

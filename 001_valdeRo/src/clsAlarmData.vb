@@ -21,6 +21,23 @@ Public Class clsAlarmData
     Public Name, Time, SoundFile, ActiveOnWeekdays As String
     Public Active, SoundOn As Boolean, SoundVolume As Integer, VibrationOn As Boolean, VibrationType As Integer
     ''' <summary>
+    ''' Defaults of an alarm that Timers.xml doesn't hold yet: off, 00:00, no weekday.
+    ''' </summary>
+    Public Sub New(ByVal name As String, ByVal soundFile As String)
+        Me.Name = name
+        Me.SoundFile = soundFile
+        WriteStrings()
+    End Sub
+    ''' <summary>
+    ''' Must run after the data is read, so that mytime and daymask match Time and
+    ''' ActiveOnWeekdays; an unreadable time keeps mytime.
+    ''' </summary>
+    Friend Sub ReadStrings()
+        Dim ok As Boolean, t As Date = nt.DateTime.Str2Time(Time, ok)
+        If ok Then mytime = t
+        daymask = GetDayMask(ActiveOnWeekdays)
+    End Sub
+    ''' <summary>
     ''' Must run before the data is written, so that Time and ActiveOnWeekdays match mytime and
     ''' daymask.
     ''' </summary>

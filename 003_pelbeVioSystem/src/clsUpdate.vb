@@ -387,7 +387,7 @@ Public Class clsUpdate
 #Region " update - action "
 	Friend Shared Function updateOnStart() As Boolean
 		Dim child_update_path As String = "\Temp\UPDATE\UpdateOnStart"
-		Dim embedded_update_path As String = "VarioUltra\EmbeddedUpdate"
+		Dim embedded_update_path As String = nt.Strings.Pathes.Local & "\EmbeddedUpdate"
 
 		' check if update is available:
 		Select Case checkEmbeddedUpdate(embedded_update_path)
@@ -402,17 +402,17 @@ Public Class clsUpdate
                 System.IO.Directory.Move(embedded_update_path, child_update_path)
 
                 If System.IO.Directory.Exists(child_update_path & "\APPS_UPGRADE\VarioUltra") AndAlso _
-                    System.IO.Directory.Exists("VarioUltra\User") _
+                    System.IO.Directory.Exists(nt.Strings.Pathes.User) _
                     Then
                     Try
                         writeLogfile("copy settings: move VarioUltra\USER to " & child_update_path & "\APPS_UPGRADE\")
-                        copyDirectory("VarioUltra\User", child_update_path & "\APPS_UPGRADE\VarioUltra\User", False)
+                        copyDirectory(nt.Strings.Pathes.User, child_update_path & "\APPS_UPGRADE\VarioUltra\User", False)
                     Catch ex As Exception
                     End Try
                 End If
 			Case -1
 				' crc failed!
-                nt.StandardDialogs.MsgBox.Show(str.err_updateFailedCrc, nt.StandardDialogs.MsgBox.enButtons.OK, nt.StandardDialogs.MsgBox.enDefaultBt.Button1, Nothing)
+                nt.StandardDialogs.MsgBox.Show(str.err_updateFailedCrc, nt.StandardDialogs.MsgBox.enButtons.OK, nt.StandardDialogs.MsgBox.enDefaultBt.BtOK, Nothing)
                 Return False
 		End Select
 
@@ -458,9 +458,9 @@ Public Class clsUpdate
             updateOccurred = True
             Try
                 writeLogfile("NT: renaming folder 'VarioUltra'")
-                System.IO.Directory.Move("VarioUltra", "VarioUltra_" & timestamp & "_old")
+                System.IO.Directory.Move(nt.Strings.Pathes.Local, nt.Strings.Pathes.Local & "_" & timestamp & "_old")
                 writeLogfile("NT: moving " & srcpath & "\APPS_UPGRADE\VarioUltra to root")
-                System.IO.File.Move(srcpath & "\APPS_UPGRADE\VarioUltra", "\VarioUltra")
+                System.IO.Directory.Move(srcpath & "\APPS_UPGRADE\VarioUltra", nt.Strings.Pathes.Local)
             Catch ex As Exception
                 writeLogfile("NT-update failed!")
             End Try
@@ -471,9 +471,9 @@ Public Class clsUpdate
             updateOccurred = True
             Try
                 writeLogfile("OS: renaming nk.bin")
-                System.IO.File.Move("nk.bin", "nk_" & timestamp & ".old")
+                System.IO.File.Move("\nk.bin", "\nk_" & timestamp & ".old")
                 writeLogfile("OS: moving " & srcpath & "\OS\nk.bin to root")
-                System.IO.File.Move(srcpath & "\OS\nk.bin", "nk.bin")
+                System.IO.File.Move(srcpath & "\OS\nk.bin", "\nk.bin")
             Catch ex As Exception
                 writeLogfile("OS-update failed!")
             End Try
@@ -493,7 +493,7 @@ Public Class clsUpdate
         If System.IO.Directory.Exists(srcpath & "\OS") Then
             Try
                 writeLogfile("OS: moving \OS")
-                System.IO.File.Move(srcpath & "\OS", destpath & "\OS")
+                System.IO.Directory.Move(srcpath & "\OS", destpath & "\OS")
                 movedOccurred = True
             Catch ex As Exception
                 writeLogfile("OS-move failed!")
@@ -504,7 +504,7 @@ Public Class clsUpdate
         If System.IO.Directory.Exists(srcpath & "\APPS_UPGRADE") Then
             Try
                 writeLogfile("NT: moving \APPS_UPGRADE")
-                System.IO.File.Move(srcpath & "\APPS_UPGRADE", destpath & "\APPS_UPGRADE")
+                System.IO.Directory.Move(srcpath & "\APPS_UPGRADE", destpath & "\APPS_UPGRADE")
                 movedOccurred = True
             Catch ex As Exception
                 writeLogfile("NT-move failed!")
@@ -619,9 +619,9 @@ Public Class clsUpdate
 
 	Private Shared Sub prepareUpdateFolder(Optional ByVal deleteContent As Boolean = False)
 		' check if we have to create a Temp-Folder:
-		If Not System.IO.Directory.Exists("Temp") Then
+		If Not System.IO.Directory.Exists(nt.Strings.Pathes.Temp) Then
             writeLogfile("creating Temp-folder", True)
-			System.IO.Directory.CreateDirectory("Temp")
+			System.IO.Directory.CreateDirectory(nt.Strings.Pathes.Temp)
 		End If
 
 		' check if we have to create a UPDATE-Folder:

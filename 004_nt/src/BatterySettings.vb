@@ -1,4 +1,4 @@
-Imports nt.VarioLib
+Imports VarioLib
 Imports nt.ProntoLib2.PowerManagement
 Imports System.IO
 Partial Friend Class BatterySettings
@@ -69,7 +69,7 @@ Partial Friend Class BatterySettings
         End Try
 
 
-        TB_Voltage.Text = BatteryVoltage.ToString(MyCultureInfo)
+        TB_Voltage.Text = BatteryVoltage.ToString(Strings.MyCultureInfo)
         TB_Charge.Text = BatteryCharge.ToString
         TB_Capacity.Text = BatteryCapacity.ToString
         TB_Current.Text = Current.ToString
@@ -135,7 +135,7 @@ Partial Friend Class BatterySettings
     Friend Shared Sub write_log(Optional ByVal warning As String = "")
         ' While logging is off, warnings are dropped even though the handlers stay attached.
         If Not Power.PowerSettings.WriteLogFile Then Return
-        Dim dt As DateTime = Clock.LocalTime
+        Dim dt As Date = Clock.LocalTime
         Dim s As String = dt.ToShortDateString() & ";" & dt.ToShortTimeString() & ";"
         s &= BatteryVoltage.ToString & ";"
         s &= Current & ";"
@@ -175,9 +175,9 @@ Partial Friend Class BatterySettings
         If warning <> "" Then
             s &= ";" & warning
         End If
-        s &= "," & nt.VarioLib.Battery.CurrentState.CalibrationStatus.ToString & ","
-        s &= nt.VarioLib.Battery.CurrentState.AverageCurrent.ToString & "mA;"
-        s &= nt.VarioLib.Battery.CurrentState.EnergyAvailablePercent.ToString & "%"
+        s &= "," & VarioLib.Battery.CurrentState.CalibrationStatus.ToString & ","
+        s &= VarioLib.Battery.CurrentState.AverageCurrent.ToString & "mA;"
+        s &= VarioLib.Battery.CurrentState.EnergyAvailablePercent.ToString & "%"
 
         Dim head As String = "Date;Time;Voltage(V);Current(mA);Charge(mAh);Capacity(mAh);IsEmpty; ACPower;Charging;UserChargeState;UserPercent;Warning;calibrated;LastCycle(Empty,Full,Unknown); AverageCurrent; LifePercent"
         write_to_file(s, head)

@@ -415,6 +415,7 @@ Public Class Braille
             Dim DataFileName As String
 
             DataFileName = path + "\" + FN
+            If Not File.Exists(DataFileName) Then Globals.err_file.write("file '" + DataFileName + "' not found!", True) : Return False
             Dim sr As FileStream = File.OpenRead(DataFileName)
 
             ' The file holds one dots byte per UTF-16 code unit, indexed by AscW.
@@ -427,6 +428,7 @@ Public Class Braille
                 y += 1
             End While
             sr.Close()
+            Return True
         End Function
 
         Friend Shared Sub CalculateB2UTable()
@@ -998,6 +1000,7 @@ Public Class Braille
             End Property
             Public Sub New(ByVal BrlDev As clsBrlOutDev)
                 brl = New VarioLib.Braille("INTERNAL", "INTERNAL")
+                keyHnd = New clsExtBrlKeys(BrlDev)
             End Sub
 
 

@@ -112,7 +112,7 @@ Public Class BrailleDisplayMode
     End Sub
 
     ''' <summary>
-    ''' True between BT_TURNING_ON and BT_ON. While it is set, ShowChannel_and_SwitchonBT does not
+    ''' True between BT_TURNING_ON and BT_STATE_UP. While it is set, ShowChannel_and_SwitchonBT does not
     ''' call Bluetooth.On again, but it still shows the "starting" hint.
     ''' </summary>
     Private Shared isBtTurningOn As Boolean = False
@@ -121,9 +121,9 @@ Public Class BrailleDisplayMode
         Select Case Bluetooth.State
             Case VarioLib.Bluetooth.BT_STATE.BT_TURNING_ON
                 isBtTurningOn = True
-            Case VarioLib.Bluetooth.BT_STATE.BT_ON
+            Case VarioLib.Bluetooth.BT_STATE.BT_STATE_UP
                 isBtTurningOn = False
-            Case VarioLib.Bluetooth.BT_STATE.BT_OFF
+            Case VarioLib.Bluetooth.BT_STATE.BT_STATE_OFF
                 ' Reported only while the mode switch is on.
                 If DeviceButtons.ModeSwitch = True Then
                     ShowMessage(str.BluetoothOff)
@@ -329,7 +329,7 @@ Public Class BrailleDisplayMode
         ' While battery calibration is not completed, the percentage gets the Approximately
         ' prefix.
         Dim charge As String = Power.Charge().ToString
-        If Battery.CurrentState.CalibrationStatus <> Battery.CalibtrationStates.completed Then
+        If Battery.CurrentState.CalibrationStatus <> Battery.CalibtrationStates.Calibrated Then
             charge = Strings.General.Approximately & charge
 
         End If
@@ -394,7 +394,7 @@ Public Class BrailleDisplayMode
         ' SwitchonBtAutomatically is set. Nothing is done when Bluetooth is already on or turning
         ' on.
         If isBT OrElse settings.SwitchonBtAutomatically Then
-            If VarioLib.Bluetooth.State <> VarioLib.Bluetooth.BT_STATE.BT_ON AndAlso isBtTurningOn = False Then
+            If VarioLib.Bluetooth.State <> VarioLib.Bluetooth.BT_STATE.BT_STATE_UP AndAlso isBtTurningOn = False Then
                 switchon_BT = True
             End If
         End If

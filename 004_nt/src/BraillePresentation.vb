@@ -97,7 +97,7 @@ Friend Class BraillePresentation
     Private Sub BT_OK_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles BT_OK.Click
         Dim leftmargin As Integer
         Dim rightmargin As Integer
-        leftmargin = read_int(Me.TB_LeftMargin.Text)
+        leftmargin = nt.Strings.read_int(Me.TB_LeftMargin.Text)
         ' Both margins are checked before either is stored, so an out-of-range entry applies
         ' nothing and leaves the form open.
         If (leftmargin < 0 OrElse leftmargin > 100) Then
@@ -105,7 +105,7 @@ Friend Class BraillePresentation
             nt.StandardDialogs.MsgBox.ShowMessage(strings.MsgLeftMarginOutOfRange.Replace("_VALUE_", leftmargin.ToString), StandardDialogs.MsgBox.enMessageType.error)
             Exit Sub
         End If
-        rightmargin = read_int(Me.TB_RightMargin.Text)
+        rightmargin = nt.Strings.read_int(Me.TB_RightMargin.Text)
         If (rightmargin < 0 OrElse rightmargin > 100) Then
             Me.TB_RightMargin.Focus()
             nt.StandardDialogs.MsgBox.ShowMessage(strings.MsgRightMarginOutOfRange.Replace("_VALUE_", rightmargin.ToString), StandardDialogs.MsgBox.enMessageType.error)

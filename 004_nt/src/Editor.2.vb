@@ -16,7 +16,7 @@ Partial Public Class Editor
         ''' <summary>
         ''' Ends with a backslash, because createDefaultFile joins it directly with DefaultFilename.
         ''' </summary>
-        Public DefaultFilePath As String = "Flashdisk\EDIT\"
+        Public DefaultFilePath As String = "\Flashdisk\EDIT\"
         Public DefaultBackupPath As String = "Temp\EDIT\"
         Public SpFileNotFound As String = "file not found"
         Public SpCantOpenDocFile As String = "Cannot open this file. It may be encrypted."

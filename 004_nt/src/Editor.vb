@@ -1,9 +1,10 @@
 Imports System.IO
 Imports Konst
 Imports Braille.BrailleServices
-Imports nt.clsKeyboard.clsIE
+Imports nt.Keyboard.clsDeviceKeys
 Imports nt.XMLforms
-Imports Strings
+Imports nt.Strings
+Imports nt.Strings.Pathes
 
 Partial Public Class Editor
     Inherits System.Windows.Forms.Form
@@ -207,17 +208,17 @@ Partial Public Class Editor
         Activated = True
 
         Audio.BusyBeep_Start(Threading.ThreadPriority.Highest, "Progress.wav", False)
-        nt.Grade2Board.clsGrade2Translator.init()
+        nt.clsGrade2Translator.init()
         Audio.BusyBeep_Stop(False)
 
-        If nt.Grade2Board.clsGrade2Translator.AvailableTranslators.Count > 0 Then
+        If nt.clsGrade2Translator.AvailableTranslators.Count > 0 Then
             MI_Grade2.Enabled = True
             ProntoMenu.MI_BrlCursorGrade2.Enabled = True
-            MI_Grade2Contract.Enabled = nt.Grade2Board.clsGrade2Translator.CanContract()
-            MI_Grade2Decontract.Enabled = nt.Grade2Board.clsGrade2Translator.CanDecontract()
+            MI_Grade2Contract.Enabled = nt.clsGrade2Translator.CanContract()
+            MI_Grade2Decontract.Enabled = nt.clsGrade2Translator.CanDecontract()
 
-            If Not nt.Grade2Board.clsGrade2Translator.CanContract() Then EditorSettings.ReadContracted = False
-            If Not nt.Grade2Board.clsGrade2Translator.CanDecontract() Then EditorSettings.TypeContracted = False
+            If Not nt.clsGrade2Translator.CanContract() Then EditorSettings.ReadContracted = False
+            If Not nt.clsGrade2Translator.CanDecontract() Then EditorSettings.TypeContracted = False
         Else
             MI_Grade2.Enabled = False
             ProntoMenu.MI_BrlCursorGrade2.Enabled = False
@@ -882,6 +883,7 @@ Partial Public Class Editor
                 End If
 
                 writer = file.Create
+                file.Refresh() ' mono keeps the state from before Create, and setting attributes would fail
                 file.Attributes = IO.FileAttributes.Normal
 
                 ' Only UTF-16 text gets a byte order mark: FE FF for big-endian, FF FE for
@@ -1276,7 +1278,7 @@ Partial Public Class Editor
     End Sub
     Private Sub DoChangeTypeContracted()
         ' Typing contracted depends on decontraction being available, as in initialize.
-        If nt.Grade2Board.clsGrade2Translator.CanDecontract Then
+        If nt.clsGrade2Translator.CanDecontract Then
             If EditorSettings.TypeContracted Then
                 EditorSettings.TypeContracted = False
                 StandardDialogs.MsgBox.ShowHint(str.SpTypeUncontracted, StandardDialogs.MsgBox.enHintType.hint)
@@ -1291,7 +1293,7 @@ Partial Public Class Editor
     End Sub
     Private Sub DoChangeReadContracted()
         ' Reading contracted depends on contraction being available, as in initialize.
-        If nt.Grade2Board.clsGrade2Translator.CanContract Then
+        If nt.clsGrade2Translator.CanContract Then
             If EditorSettings.ReadContracted Then
                 EditorSettings.ReadContracted = False
                 StandardDialogs.MsgBox.ShowHint(str.SpReadUncontracted, StandardDialogs.MsgBox.enHintType.hint)
@@ -1727,8 +1729,8 @@ Partial Public Class Editor
         Select Case result
             Case Windows.Forms.DialogResult.OK
 
-                MI_Grade2Contract.Enabled = nt.Grade2Board.clsGrade2Translator.CanContract
-                MI_Grade2Decontract.Enabled = nt.Grade2Board.clsGrade2Translator.CanDecontract
+                MI_Grade2Contract.Enabled = nt.clsGrade2Translator.CanContract
+                MI_Grade2Decontract.Enabled = nt.clsGrade2Translator.CanDecontract
                 UpdateMenuVisibility()
             Case Windows.Forms.DialogResult.Cancel
 

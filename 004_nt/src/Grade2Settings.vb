@@ -35,7 +35,7 @@ Friend Class Grade2Settings
     ''' </summary>
     Public Overloads Sub Show(Optional ByVal callback As fnCallback = Nothing)
         cb = callback
-        CB_MasterswitchComputerbraille.Checked = BrailleSettings.MasterswitchComputerbraille
+        CB_MasterswitchComputerbraille.Checked = Braille.BrailleSettings.MasterswitchComputerbraille
         CB_TypeInGrade2.Checked = EditorSettings.TypeContracted
         CB_ReadInGrade2.Checked = EditorSettings.ReadContracted
 
@@ -130,11 +130,11 @@ Friend Class Grade2Settings
             .save()
         End With
         ' User data is saved and the menu refreshed only when the master switch actually changed.
-        If Not CB_MasterswitchComputerbraille.Checked = BrailleSettings.MasterswitchComputerbraille Then
+        If Not CB_MasterswitchComputerbraille.Checked = Braille.BrailleSettings.MasterswitchComputerbraille Then
 
             ' If value changed
-            BrailleSettings.MasterswitchComputerbraille = CB_MasterswitchComputerbraille.Checked
-            SaveUserData()
+            Braille.BrailleSettings.MasterswitchComputerbraille = CB_MasterswitchComputerbraille.Checked
+            Braille.SaveUserData()
             ProntoMenu.updateVisibility()
             'update Menu
         End If

@@ -680,7 +680,7 @@ Namespace BrailleCoding
             Dim BrailleCodeObject As BrailleCodeObject
             BrailleCodeObject = FindGeneralDefault(enBraillePurposes.forReading, _
                 LCID, _
-                New BrailleString(PrintText, LCID), _
+                New BrailleString(PrintText, New BrailleCultureID(LCID, enBrailleCodes.unicode)), _
                 enBrailleContext.NormalContext, _
                 enTranslationDirection.forwards)
 

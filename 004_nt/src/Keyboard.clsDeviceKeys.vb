@@ -185,7 +185,7 @@ Partial Public Class Keyboard
         ''' Uses the internal braille device unless the sender is a clsBrlOutDev. Plist holds the
         ''' routing positions in ascending order.
         ''' </summary>
-        Friend Function get_PDkeys() As clsPDkeys
+        Friend Function PDkeys() As clsPDkeys
             Dim r As New clsPDkeys
             If sender IsNot Nothing AndAlso sender.GetType.Name = "clsBrlOutDev" Then
                 r.BrlDev = CType(sender, Braille.clsBrlOutDev)

@@ -145,8 +145,8 @@ Partial Public Class Keyboard
         AddHandler ProntoLib2.ProntoInputEx.OnFnKey, AddressOf pronto_keys_OnFnKey
         AddHandler VarioUltraInputEx.OnModeSwitch, AddressOf varioUltra_keys_OnModeSwitch
         AddHandler VarioUltraInputEx.OnLockSwitch, AddressOf varioUltra_keys_OnLockSwitch
-        AddHandler BrailleDisplayMode.Started, AddressOf varioUltra_BrailleDisplayMode_Started
-        AddHandler BrailleDisplayMode.Stopped, AddressOf varioUltra_BrailleDisplayMode_Stopped
+        AddHandler VarioLib.BrailleDisplayMode.Started, AddressOf varioUltra_BrailleDisplayMode_Started
+        AddHandler VarioLib.BrailleDisplayMode.Stopped, AddressOf varioUltra_BrailleDisplayMode_Stopped
 
 
         AddHandler VarioUltraInputEx.OnInputChanged, AddressOf pronto_keys_OnInputChanged
@@ -242,7 +242,7 @@ Partial Public Class Keyboard
         End If
     End Sub
 
-    Private Shared Sub varioUltra_BrailleDisplayMode_Started(ByVal channel As BrailleDisplayMode.Channels, ByVal deviceName As String)
+    Private Shared Sub varioUltra_BrailleDisplayMode_Started(ByVal channel As VarioLib.BrailleDisplayMode.Channels, ByVal deviceName As String)
         debugsci.write("BrailleDisplayMode started: device " & deviceName)
     End Sub
 

@@ -116,7 +116,7 @@ Public Class Loader
     ''' <exclude/>
     Private Shared Sub ShowErrorMessage()
         ' Collected errors go only to the debug output here.
-        Dim t As String = err_file.Messages()
+        Dim t As String = err_file.Messages
         If t = "" Then
             Exit Sub
         Else
@@ -216,11 +216,11 @@ Public Class Loader
     ''' <remarks>Applications are searched in \Flashdisk\Pronto and \Flashdisk\Pronto\Applications</remarks>
     Private Shared Sub LoadApplications()
         Dim di As New System.IO.DirectoryInfo(Strings.Pathes.Local)
-        InstAppsInDir(di, "ntApp*.dll")
+        InstAppsInDir(di, "*.dll")
 
         ' Both folders are searched in this order, and a missing folder is skipped.
         di = New System.IO.DirectoryInfo(Strings.Pathes.Local & "\Applications")
-        InstAppsInDir(di, "ntApp*.dll")
+        InstAppsInDir(di, "*.dll")
     End Sub
 
     ''' <summary>Load all applications in a specific directory into memory.</summary>

@@ -10,7 +10,7 @@ Friend Class Suspend
         '-alarmtimer checken ----
         AlarmManager.EnterPollingMode()
         If AlarmManager.PollAlarms(True) Then
-            Return False
+            AlarmManager.ExitPollingMode() : Return False
         End If
 
         '-Fremdanwendungen checken ------------
@@ -19,12 +19,12 @@ Friend Class Suspend
         ' reference.
         AppManager.SendRequestSuspendEvent(denied)
         If denied Then
-            Return False
+            AlarmManager.ExitPollingMode() : Return False
         End If
 
         '-Nachrichten --------
         If Not StandardDialogs.StatusBox.IsFree() OrElse Tools.Zip.Busy() Then
-            Return False
+            AlarmManager.ExitPollingMode() : Return False
         End If
         ' Background audio is stopped only after the earlier checks pass, and before the busy
         ' check that follows.
@@ -33,7 +33,7 @@ Friend Class Suspend
         ' A pending status also refuses the suspend, not only busy.
         If busy.status <> enBusyStatus.free Then
             debugsci.write(busy.status_msg())
-            Return False
+            AlarmManager.ExitPollingMode() : Return False
         End If
 
         suspending()

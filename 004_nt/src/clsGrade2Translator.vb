@@ -98,7 +98,7 @@ Friend Class clsGrade2Translator
 
     Friend Shared Sub init()
         AvailableTranslators = New List(Of GradeTwo)
-        Dim di As New DirectoryInfo(Pathes.Local)
+        Dim di As New DirectoryInfo(Strings.Pathes.Local)
         ' Only files matching ntGrade2*.dll in Pathes.Local are loaded. A missing folder leaves
         ' the list empty.
         LoadTransInDir(di, "ntGrade2*.dll")
@@ -221,7 +221,7 @@ Friend Class clsGrade2Translator
         Try
             Dim Assemb As Assembly = Assembly.LoadFrom(fullName)
             Dim Modul As [Module] = Assemb.GetModules()(0)
-            Dim myType As Type = Modul.GetType(Pathes.remove_ext(Modul.Name) & ".Translators")
+            Dim myType As Type = Modul.GetType(Strings.Pathes.remove_ext(Modul.Name) & ".Translators")
             ' If the type is missing, myType is Nothing, this call throws, and the Catch skips the
             ' file.
             Dim myMethod As MethodInfo = myType.GetMethod("init")

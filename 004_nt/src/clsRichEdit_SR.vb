@@ -1,6 +1,7 @@
 Imports nt.BrailleCoding
 Imports nt.Config
 Imports nt.Braille
+Imports nt.Strings
 
 
 Friend Class clsRichEdit_SR

@@ -622,7 +622,7 @@ Friend Class clsErrorFile
     Private fname As String
 
     Public Sub New(ByVal FName As String)
-        fname = FName
+        Me.fname = FName
     End Sub
 
     Public Sub write(ByVal text As String, ByVal IsUserMessage As Boolean)
@@ -650,7 +650,7 @@ Friend Class clsLogFile
     Private fname As String
 
     Public Sub New(ByVal FName As String)
-        fname = FName
+        Me.fname = FName
     End Sub
 
     Public Sub write(ByVal msg As String)

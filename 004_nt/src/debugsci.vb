@@ -50,7 +50,7 @@ Public Class debugsci
 
         Dim Line As String = ""
         For Each b In content
-            Line &= Tables.dots_to_char(b)
+            Line &= Braille.Tables.dots_to_char(b)
         Next
         ' Output is skipped only when text, cursor, marker start and marker length all equal the
         ' last call; the empty branch falls through to the write.

@@ -155,6 +155,7 @@ namespace zenleMex
 					  catch (System.Exception) 
 					  { 
 					  }
+					  nt.Braille.Busy.stop();
 				  }
 			  // Hide keeps the form instance alive, so ShowBTName can show the same dialog again.
 			  this.Hide();

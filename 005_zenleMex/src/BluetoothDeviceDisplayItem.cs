@@ -1,6 +1,6 @@
 namespace zenleMex
 {
-    using VarioLib.Bluetooth;
+    using static VarioLib.Bluetooth;
     using System.Text;
 
     class BluetoothDeviceDisplayItem

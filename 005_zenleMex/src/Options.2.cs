@@ -2,7 +2,7 @@ namespace zenleMex
 {
     using System;
 
-    public class Options
+    public partial class Options
     {
         public Options()
         {

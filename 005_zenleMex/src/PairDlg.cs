@@ -1,5 +1,4 @@
 using nt;
-using nt.Hardware;
 using System;
 using System.Windows.Forms;
 

@@ -326,7 +326,7 @@ namespace zenleMex
             
             delegate(DialogResult DlgResult)
             {
-                Audio.BusyBeep_Stop(false);
+                nt.Audio.BusyBeep_Stop(false);
                 setFocusOnDevicesList(true);
             },
             500, 0, 500);
@@ -473,13 +473,13 @@ namespace zenleMex
                         return;
                     }
 
-                    Audio.BusyBeep_Stop(false);
+                    nt.Audio.BusyBeep_Stop(false);
                     StringBuilder res = new StringBuilder(pairDevice.Name);
 
                     if (pairResult)
                     {
                         res.Append(options.localizationStrings.PairSuccessful);
-                        MsgBox.Show(res.ToString(), MsgBox.enButtons.mbOk, MsgBox.enDefaultBt.Bt1,
+                        MsgBox.Show(res.ToString(), MsgBox.enButtons.OK, MsgBox.enDefaultBt.BtOK,
                         delegate(DialogResult dlgResult)
                         {
                             setFocusOnDevicesList(true);
@@ -488,7 +488,7 @@ namespace zenleMex
                     else
                     {
                         res.Append(options.localizationStrings.PairUnsuccessful);
-                        MsgBox.Show(res.ToString(), MsgBox.enButtons.mbOk, MsgBox.enDefaultBt.Bt1,
+                        MsgBox.Show(res.ToString(), MsgBox.enButtons.OK, MsgBox.enDefaultBt.BtOK,
                         delegate(DialogResult dlgResult)
                         {
                             setFocusOnDevicesList(true);
@@ -530,7 +530,7 @@ namespace zenleMex
                 StringBuilder sb = new StringBuilder(device.Name);
                 sb.Append(options.localizationStrings.PairSuccessful);
 
-                MsgBox.Show(sb.ToString(), MsgBox.enButtons.mbOk, MsgBox.enDefaultBt.Bt1,
+                MsgBox.Show(sb.ToString(), MsgBox.enButtons.OK, MsgBox.enDefaultBt.BtOK,
                 delegate(DialogResult dlgResult)
                 {
                     setFocusOnDevicesList(true);
@@ -541,7 +541,7 @@ namespace zenleMex
                 StringBuilder sb = new StringBuilder(device.Name);
                 sb.Append(options.localizationStrings.PairUnsuccessful);
 
-                MsgBox.Show(sb.ToString(), MsgBox.enButtons.mbOk, MsgBox.enDefaultBt.Bt1,
+                MsgBox.Show(sb.ToString(), MsgBox.enButtons.OK, MsgBox.enDefaultBt.BtOK,
                 delegate(DialogResult dlgResult) 
                 {
                     setFocusOnDevicesList(true);

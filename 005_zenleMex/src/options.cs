@@ -1,4 +1,3 @@
-using nt.Localization;
 using nt;
 
 namespace zenleMex

@@ -6,7 +6,7 @@ using System.Text;
 using System.Xml;
 using System.Xml.XPath;
 using System.Xml.Schema;
-using nt.Strings;
+using static nt.Strings;
 using nt.BrailleCoding;
 namespace ntGrade2_Liblouis
 {
@@ -88,9 +88,9 @@ namespace ntGrade2_Liblouis
 						// A grade other than 1 or 2 leaves the code at 0.
 						enBrailleCodes gr = 0;
 						if (t.Grade == 1)
-							gr = enBrailleCodes.Grade1;
+							gr = enBrailleCodes.grade1;
 						else if (t.Grade == 2)
-							gr = enBrailleCodes.Grade2;
+							gr = enBrailleCodes.grade2;
 						BrailleCultureID ID = new BrailleCultureID(t.LCID, gr);
 						string dots = "6-dot";
 						if (t.Dots == 8)
@@ -429,8 +429,8 @@ namespace ntGrade2_Liblouis
 		private bool IsSuitableForPrintToBraille(string str, BrailleCultureID brailleCulture, enBraillePurposes purpose)
 		{
 			char ch, ch1;
-			// An undefined purpose accepts any string.
-			if (purpose == enBraillePurposes.Undefined)
+			// The purpose forAnything accepts any string.
+			if (purpose == enBraillePurposes.forAnything)
 				return true;
 			char last = (char)0;
 			for (int i = 0; i < str.Length; i++) 
@@ -529,9 +529,9 @@ namespace ntGrade2_Liblouis
 		private bool CorrectNumericString(BrailleString BrlStr) 
 		{
 			char ch = getNumberSign(BrlStr.BrlCuID);
-			// The number sign is added only in braille-table context, and only when the first cell
+			// The number sign is added only in braille context, and only when the first cell
 			// is in the allowed start set. A false return leaves the content unchanged.
-			if (BrlStr.BrlCuID.Context() == enContext.BrailleTable && ch != 0) 
+			if (BrlStr.BrlCuID.Context() == enContext.braille && ch != 0) 
 			{
 				if (allowedAtStartOfNumber.IndexOf(BrlStr.content[0]) == -1)
 					return false;
@@ -544,17 +544,17 @@ namespace ntGrade2_Liblouis
 		private bool CorrectAutocapitalString(BrailleString BrlStr, enCapitalizationOption capOption)
 		{
 			char ch = getCapitalSign(BrlStr.BrlCuID);
-			if (BrlStr.BrlCuID.Context() == enContext.BrailleTable
+			if (BrlStr.BrlCuID.Context() == enContext.braille
 				&& ch != 0) 
 			{
 				// Content that already starts with the capital sign is left alone. With
-				// UseComputerBraille, two signs end up in front; with Prefix, one. Any other
+				// All, two signs end up in front; with Initial, one. Any other
 				// option adds nothing. The method always returns false.
 				if (BrlStr.content[0] != ch) 
 				{
-					if (capOption == enCapitalizationOption.Prefix || capOption == enCapitalizationOption.UseComputerBraille) 
+					if (capOption == enCapitalizationOption.Initial || capOption == enCapitalizationOption.All) 
 					{
-						if (capOption == enCapitalizationOption.UseComputerBraille)
+						if (capOption == enCapitalizationOption.All)
 							BrlStr.content = ch + BrlStr.content; // word sign
 						//1 letter sign
 						BrlStr.content = ch + BrlStr.content;

@@ -39,7 +39,7 @@ Namespace BrailleCoding
                 Return BrlCuID.LCID
             End Get
         End Property
-        Public ReadOnly Property Context As nt.enContext
+        Public ReadOnly Property Context As enContext
             Get
                 Return BrlCuID.Context
             End Get
@@ -95,7 +95,7 @@ Namespace BrailleCoding
         Private _ParseBeforeContract As fnParseBeforeContract
         Public Delegate Function fnCorrectNumericString(ByVal BrlStr As BrailleString) As Boolean
         Private _CorrectNumericString As fnCorrectNumericString
-        Public Delegate Function fnCorrectAutocapitalString(ByVal BrlStr As BrailleString, ByVal capOption As nt.enCapitalizationOption) As Boolean
+        Public Delegate Function fnCorrectAutocapitalString(ByVal BrlStr As BrailleString, ByVal capOption As enCapitalizationOption) As Boolean
         Private _CorrectAutocapitalString As fnCorrectAutocapitalString
 
 
@@ -552,7 +552,7 @@ Namespace BrailleCoding
                 Return _AsciiBrailleToUnicodeBraille(AsciiString, BrlCuID)
             End If
         End Function
-        Public Function UnicodeBrailleToAsciiBraille(ByVal UnicodeString As String, ByVal settings As nt.BRFparameters) As String
+        Public Function UnicodeBrailleToAsciiBraille(ByVal UnicodeString As String, ByVal settings As BRFparameters) As String
             If _UnicodeBrailleToAsciiBraille Is Nothing Then
                 Return UnicodeString
             Else
@@ -574,7 +574,7 @@ Namespace BrailleCoding
         ''' <summary>
         ''' Codes that give no check accept every string.
         ''' </summary>
-        Public Function IsSuitableForString(ByVal str As String, ByVal purpose As nt.enBraillePurposes) As Boolean
+        Public Function IsSuitableForString(ByVal str As String, ByVal purpose As enBraillePurposes) As Boolean
             If _CanContractString Is Nothing Then
                 Return True
             Else
@@ -585,14 +585,14 @@ Namespace BrailleCoding
         ''' Both correction helpers return False when the code provides no function, the same result
         ''' as no correction having been made.
         ''' </summary>
-        Public Function CorrectNumericString(ByVal BrlStr As nt.BrailleString) As Boolean
+        Public Function CorrectNumericString(ByVal BrlStr As BrailleString) As Boolean
             If Not _CorrectNumericString Is Nothing Then
                 Return _CorrectNumericString(BrlStr)
             Else
                 Return False
             End If
         End Function
-        Public Function CorrectAutocapitalString(ByVal BrlStr As nt.BrailleString, ByVal capOption As enCapitalizationOption) As Boolean
+        Public Function CorrectAutocapitalString(ByVal BrlStr As BrailleString, ByVal capOption As enCapitalizationOption) As Boolean
             If Not _CorrectAutocapitalString Is Nothing Then
                 Return _CorrectAutocapitalString(BrlStr, capOption)
             Else

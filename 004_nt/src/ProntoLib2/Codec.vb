@@ -1,6 +1,10 @@
 Namespace ProntoLib2
 Public Class Codec
 
+    Public Enum CodecModes
+        SpeakerPhone
+    End Enum
+
     Private _Speaker As Boolean = True
 
     ''' <summary>

@@ -255,7 +255,7 @@ Public Partial Class MsgBox
 
         Me.Focus()
         ' Focus is put on the message text so key handlers see TbMessage as the active control.
-        Me.TbMessage.Focus()
+        Me.FormReader.SetInitialFocus(Me.TbMessage)
         Me.Show()
         ' Aborted callbacks run only after the new content is shown, so a callback that opens the
         ' box again finds it already occupied and does not clear it.

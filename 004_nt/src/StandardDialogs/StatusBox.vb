@@ -228,7 +228,7 @@ Public Class StatusBox
 		' Stopped first so a slow fnDoWork or fnIsWorkDone is not re-entered, and restarted only
 		' after it returns.
 		Timer.Enabled = False
-		ResetCounter()
+		Power.ResetCounter()
 
 		Select Case Status
 			Case enStatus.wait_before_starting_DoWork
@@ -353,7 +353,7 @@ Public Class StatusBox
 						BtCancel_Click(Nothing, Nothing)
 					End If
 
-				Case Windows.Forms.Keys.Tab, 65545
+				Case Windows.Forms.Keys.Tab, Windows.Forms.Keys.Shift Or Windows.Forms.Keys.Tab
 					If CancelButtonEnabled Then e.Handled = False
 
 				Case Windows.Forms.Keys.Left, Windows.Forms.Keys.Right

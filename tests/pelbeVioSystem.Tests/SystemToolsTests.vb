@@ -1,0 +1,175 @@
+''' <summary>
+''' The three jobs of the System menu, run through the forms that pelbeVioSystem.Loader.load creates.
+''' The device paths (\Flashdisk, \Temp, the root) are those of the program (MONO_IOMAP maps them).
+''' </summary>
+Public Class SystemToolsTests
+
+    Shared Sub New()
+        ' The program's folder (Pathes.Local, which an update replaces) is a scratch folder here,
+        ' holding the braille tables the busy messages need.
+        Dim local As String = Path.Combine(Path.GetTempPath(), "pelbeVioSystem.Tests", "VarioUltra")
+        Directory.CreateDirectory(Path.Combine(local, "Braille"))
+        For Each f As String In Directory.GetFiles(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Braille"))
+            File.Copy(f, Path.Combine(local, "Braille", Path.GetFileName(f)), True)
+        Next
+        Environment.SetEnvironmentVariable("NT_DEVICE_DIR", local)
+        For Each started As String In New String() {"nt.Config", "nt.Braille"}
+            GetType(nt.AppManager).Assembly.GetType(started).GetMethod("init", Flags, Nothing, Type.EmptyTypes, Nothing).Invoke(Nothing, Nothing)
+        Next
+        pelbeVioSystem.Loader.load()
+    End Sub
+
+    Private Const Flags As BindingFlags = BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.Static
+
+    ''' <summary>Reads a field or property, or calls a method, of an object or (given a Type) of a class.</summary>
+    Private Shared Function Member(ByVal obj As Object, ByVal name As String, ParamArray args() As Object) As Object
+        Dim t As Type = If(TypeOf obj Is Type, CType(obj, Type), obj.GetType())
+        Dim target As Object = If(TypeOf obj Is Type, Nothing, obj)
+        Dim p As PropertyInfo = t.GetProperty(name, Flags)
+        If p IsNot Nothing Then Return p.GetValue(target, Nothing)
+        Dim f As FieldInfo = t.GetField(name, Flags)
+        If f IsNot Nothing Then Return f.GetValue(target)
+        Return t.GetMethod(name, Flags).Invoke(target, args)
+    End Function
+
+    Private Shared Function Text(ByVal name As String) As String
+        Return CStr(Member(Member(GetType(clsUpdate), "str"), name))
+    End Function
+
+    Private Shared Sub MakeUpdateZip(ByVal zip As String, ByVal crc As String)
+        Directory.CreateDirectory(Path.GetDirectoryName(zip))
+        If File.Exists(zip) Then File.Delete(zip)
+        Using z As ZipArchive = ZipFile.Open(zip, ZipArchiveMode.Create)
+            For Each entry As String() In New String()() {
+                    New String() {"Update/"}, New String() {"Update/APPS_UPGRADE/"}, New String() {"Update/APPS_UPGRADE/VarioUltra/"},
+                    New String() {"Update/description.xml", "<description><name>Test update</name><text>new files</text></description>"},
+                    New String() {"Update/crc32", "APPS_UPGRADE\VarioUltra\new.txt " & crc},
+                    New String() {"Update/APPS_UPGRADE/VarioUltra/new.txt", "123456789"}}
+                Dim e As ZipArchiveEntry = z.CreateEntry(entry(0))
+                If entry.Length > 1 Then
+                    Using w As New StreamWriter(e.Open())
+                        w.Write(entry(1))
+                    End Using
+                End If
+            Next
+        End Using
+    End Sub
+
+    ''' <summary>Lists the zip in the update form, opens it and runs the preparation; returns the update form.</summary>
+    Private Shared Function OpenAndPrepare(ByVal zip As String) As clsUpdate
+        Dim su As Object = Member(GetType(SystemTools), "TheUpdate")
+        Member(su, "ShowMe")
+        Dim lb As ListBox = CType(Member(su, "LB_UpdateFiles"), ListBox)
+        lb.SelectedIndex = lb.Items.Cast(Of Object).ToList.FindIndex(Function(i) i.ToString = "fd " & Path.GetFileNameWithoutExtension(zip).Substring(13))
+        Assert.True(lb.SelectedIndex >= 0)
+        Member(su, "BT_Open_Click", Nothing, EventArgs.Empty)
+        Dim upd As clsUpdate = CType(Member(GetType(SystemUpdate), "frmUpdate"), clsUpdate)
+        Assert.Contains("Test update", CType(Member(upd, "TB_Description"), TextBox).Text)
+        Member(upd, "prepare")
+        Return upd
+    End Function
+
+    <Fact>
+    Public Sub UpdateZipIsFoundCheckedAndInstalledKeepingTheOldFolder()
+        Dim zip As String = nt.Strings.Pathes.Flashdisk & "\vario_update_test_good.zip"
+        Dim local As String = nt.Strings.Pathes.Local
+        MakeUpdateZip(zip, "CBF43926")
+        Try
+            Dim upd As clsUpdate = OpenAndPrepare(zip)
+            Assert.Equal(Text("status_readyForInstall"), CType(Member(upd, "TB_Status"), TextBox).Text)
+            Member(upd, "BT_UpdateNow_Click", Nothing, EventArgs.Empty)
+
+            Assert.Equal("123456789", File.ReadAllText(local & "\new.txt"))
+            Assert.Single(Directory.GetDirectories(Path.GetDirectoryName(Path.GetFullPath(local)), Path.GetFileName(local) & "_*_old"))
+            Assert.Equal("RestartOS", myTools.LastRequest)
+            ' The user folder was carried over (retain settings is ticked by default), log included.
+            Assert.Contains("crc ok (CBF43926)", File.ReadAllText(nt.Strings.Pathes.User & "\Updatelog.txt"))
+        Finally
+            File.Delete(zip)
+            RestoreProgramFolder()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub PendingUpdateIsInstalledWhenLoadingFinishes()
+        Dim embedded As String = nt.Strings.Pathes.Local & "\EmbeddedUpdate\APPS_UPGRADE\VarioUltra"
+        Directory.CreateDirectory(embedded)
+        File.WriteAllText(embedded & "\new.txt", "pending")
+        Try
+            nt.AppManager.RaiseEvent_OnLoadFinished()
+            Assert.Equal("pending", File.ReadAllText(nt.Strings.Pathes.Local & "\new.txt"))
+            Assert.False(Directory.Exists("\Temp\UPDATE\UpdateOnStart"))
+        Finally
+            RestoreProgramFolder()
+        End Try
+    End Sub
+
+    ''' <summary>Puts the program folder that an update set aside back in place.</summary>
+    Private Shared Sub RestoreProgramFolder()
+        Dim local As String = nt.Strings.Pathes.Local
+        For Each backup As String In Directory.GetDirectories(Path.GetDirectoryName(Path.GetFullPath(local)), Path.GetFileName(local) & "_*_old")
+            If Directory.Exists(local) Then Directory.Delete(local, True)
+            Directory.Move(backup, local)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub UpdateWithWrongCrcIsRefused()
+        Dim zip As String = nt.Strings.Pathes.Flashdisk & "\vario_update_test_bad.zip"
+        MakeUpdateZip(zip, "DEADBEEF")
+        Try
+            Dim upd As clsUpdate = OpenAndPrepare(zip)
+            Assert.Equal(Text("status_preparationFailed"), CType(Member(upd, "TB_Status"), TextBox).Text)
+            Assert.False(CType(Member(upd, "BT_UpdateNow"), Button).Enabled)
+            Assert.Contains("crc-error: calculated=CBF43926, expected=DEADBEEF", File.ReadAllText(nt.Strings.Pathes.User & "\Updatelog.txt"))
+        Finally
+            File.Delete(zip)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub CleanupListsOldBackupsAndTempAndRemovesThem()
+        File.WriteAllText("\nk_test.old", New String("x"c, 3000))
+        Directory.CreateDirectory("\VarioUltra_test_old")
+        File.WriteAllText("\VarioUltra_test_old\a.txt", New String("x"c, 2048))
+        Directory.CreateDirectory("\Temp\cleanuptest")
+        Try
+            Dim cl As Object = Member(GetType(SystemTools), "TheCleanup")
+            Member(cl, "ShowMe")
+            Assert.Contains("kB", CType(Member(cl, "TB_Info"), TextBox).Text)
+            For Each cb As String In New String() {"CB_OsBackups", "CB_SoftwareBackups", "CB_Temp"}
+                Assert.True(CType(Member(cl, cb), CheckBox).Enabled)
+                CType(Member(cl, cb), CheckBox).Checked = True
+            Next
+            Member(cl, "cleanupNow")
+
+            Assert.False(File.Exists("\nk_test.old"))
+            Assert.False(Directory.Exists("\VarioUltra_test_old"))
+            Assert.False(Directory.Exists("\Temp\cleanuptest"))
+        Finally
+            File.Delete("\nk_test.old")
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub FactoryResetDeletesTheChosenGroupAndRestarts()
+        Dim user As String = nt.Strings.Pathes.User
+        Directory.CreateDirectory(user)
+        File.WriteAllText(user & "\bt.xml", "<bt/>")
+        File.WriteAllText(user & "\resettest.xml", "<settings/>")
+        Try
+            Dim fr As Object = Member(GetType(SystemTools), "TheReset")
+            Member(fr, "ShowMe")
+            Assert.True(CType(Member(fr, "CB_BTPairings"), CheckBox).Enabled)
+            CType(Member(fr, "CB_BTPairings"), CheckBox).Checked = True
+            Member(fr, "DoReset")
+
+            Assert.False(File.Exists(user & "\bt.xml"))
+            Assert.True(File.Exists(user & "\resettest.xml"))
+            Assert.Equal("RestartNT", myTools.LastRequest)
+        Finally
+            File.Delete(user & "\resettest.xml")
+        End Try
+    End Sub
+
+End Class
