@@ -366,21 +366,25 @@ Friend Class RichEdit
             Return 1
         End Try
         Dim head As String = Encoding.ASCII.GetString(b, 0, Math.Min(b.Length, 5))
+        ' Braille files and converted documents keep their type.
+        Dim retype As Boolean = Not type.IsBraille AndAlso Not type.isReadOnly
         If head = "{\rtf" Then
             s = FromRtf(Encoding.GetEncoding(1252).GetString(b), params)
-            If Not type.IsBraille Then type.type = enEditorFileType.RTF
+            If retype Then type.type = enEditorFileType.RTF
         ElseIf b.Length >= 2 AndAlso b(0) = &HFF AndAlso b(1) = &HFE Then
             s = Encoding.Unicode.GetString(b, 2, b.Length - 2)
-            If Not type.IsBraille Then type.type = enEditorFileType.UnicodeText
+            If retype Then type.type = enEditorFileType.UnicodeText
         ElseIf b.Length >= 2 AndAlso b(0) = &HFE AndAlso b(1) = &HFF Then
             s = Encoding.BigEndianUnicode.GetString(b, 2, b.Length - 2)
-            If Not type.IsBraille Then type.type = enEditorFileType.UnicodeText_BigEndian
+            If retype Then type.type = enEditorFileType.UnicodeText_BigEndian
         ElseIf b.Length >= 3 AndAlso b(0) = &HEF AndAlso b(1) = &HBB AndAlso b(2) = &HBF Then
             s = Encoding.UTF8.GetString(b, 3, b.Length - 3)
-            If Not type.IsBraille Then type.type = enEditorFileType.UTF8
-        ElseIf type.IsRTF AndAlso b.Length > 0 Then
+            If retype Then type.type = enEditorFileType.UTF8
+        ElseIf retype AndAlso type.IsRTF AndAlso b.Length > 0 Then
             s = Encoding.GetEncoding(1252).GetString(b)
             type.type = enEditorFileType.AnsiText
+        ElseIf type = enEditorFileType.BRF Then
+            s = Encoding.GetEncoding(28591).GetString(b) ' a BRF file read as it is (no braille code to convert it)
         Else
             s = type.Encoding.GetString(b)
         End If

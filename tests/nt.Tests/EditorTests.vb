@@ -117,7 +117,7 @@ Public Class EditorTests
         Dim f As String = Path.Combine(dir, "b.brf")
         File.WriteAllText(f, "")
         Open(f)
-        Type(String.Join(" ", Enumerable.Repeat("abcde", 20)))
+        Type(String.Join(" ", Enumerable.Repeat("⠁⠃⠉⠙⠑", 20)))
         ed.MI_FileSave.PerformClick()
         Dim lines() As String = File.ReadAllText(f).Split(New String() {vbCrLf}, StringSplitOptions.None)
         Dim p As nt.BrailleCoding.BRFparameters = nt.BrailleCoding.BrailleServices.DefaultBRFparameters

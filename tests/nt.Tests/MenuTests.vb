@@ -53,7 +53,7 @@ Public Class MenuTests
         f.TB_Interval.Text = "700"
         f.BT_OK.PerformClick()
         Assert.Equal(67, nt.Braille.BrailleSettings.EditCursor_Dots)
-        Assert.Contains(">700<", UserXml("Pronto.xml").Replace("""700""", ">700<"))
+        Assert.Contains("<EditCursor_Interval>700</EditCursor_Interval>", UserXml("Pronto.xml"))
         Assert.False(f.Visible)
     End Sub
 
@@ -92,7 +92,7 @@ Public Class MenuTests
             f.LB_U2B.SelectedItem = "menutest.u2b"
             f.BT_OK.PerformClick()
             Assert.Equal("menutest.u2b", nt.Braille.BrailleSettings.BrailleTableU2B)
-            Assert.Contains("menutest.u2b", UserXml("Pronto.xml"))
+            Assert.Contains("<BrailleTableU2B>menutest.u2b</BrailleTableU2B>", UserXml("Pronto.xml"))
         Finally
             nt.Braille.BrailleSettings.BrailleTableU2B = old
             nt.Braille.SaveUserData()
@@ -162,7 +162,7 @@ Public Class MenuTests
         Assert.Equal("H.mm", nt.DateTime.DateTimeSettings.ShortTimePattern)
         Assert.Equal(New Date(2031, 3, 4), nt.DateTime.GetLocalTime().Date)
         Assert.Equal("7.05", nt.DateTime.Time2HMStr(nt.DateTime.GetLocalTime()))
-        Assert.Contains("H.mm", UserXml("Pronto.xml"))
+        Assert.Contains("<ShortTimePattern>H.mm</ShortTimePattern>", UserXml("Pronto.xml"))
     End Sub
 
     <Fact>
@@ -173,7 +173,7 @@ Public Class MenuTests
         f.TB_Minutes.Text = "25"
         f.BT_OK.PerformClick()
         Assert.Equal(25, nt.Power.PowerSettings.AutoPowerOffMinutes)
-        Assert.Contains("25", UserXml("Pronto.xml"))
+        Assert.Contains("<AutoPowerOffMinutes>25</AutoPowerOffMinutes>", UserXml("Pronto.xml"))
     End Sub
 
     <Fact>

@@ -32,6 +32,18 @@ Public Class SystemToolsTests
         Return t.GetMethod(name, Flags).Invoke(target, args)
     End Function
 
+    ''' <summary>Clicks an item of the System submenu that the part added to the main menu.</summary>
+    Private Shared Sub MenuClick(ByVal text As String)
+        Dim entries As IEnumerable = CType(Member(GetType(nt.AppManager), "MenuEntries"), IEnumerable)
+        Dim system As MenuItem = entries.Cast(Of Object).Select(Function(e) CType(Member(e, "mi"), MenuItem)).First(Function(mi) mi.Text = "System")
+        system.MenuItems.Cast(Of MenuItem).First(Function(mi) mi.Text = text).PerformClick()
+    End Sub
+
+    ''' <summary>A click on a check box, as the user gives it.</summary>
+    Private Shared Sub Click(ByVal c As Control)
+        GetType(Control).GetMethod("OnClick", Flags).Invoke(c, New Object() {EventArgs.Empty})
+    End Sub
+
     Private Shared Function Text(ByVal name As String) As String
         Return CStr(Member(Member(GetType(clsUpdate), "str"), name))
     End Function
@@ -58,14 +70,14 @@ Public Class SystemToolsTests
     ''' <summary>Lists the zip in the update form, opens it and runs the preparation; returns the update form.</summary>
     Private Shared Function OpenAndPrepare(ByVal zip As String) As clsUpdate
         Dim su As Object = Member(GetType(SystemTools), "TheUpdate")
-        Member(su, "ShowMe")
+        MenuClick("Update software")
         Dim lb As ListBox = CType(Member(su, "LB_UpdateFiles"), ListBox)
         lb.SelectedIndex = lb.Items.Cast(Of Object).ToList.FindIndex(Function(i) i.ToString = "fd " & Path.GetFileNameWithoutExtension(zip).Substring(13))
         Assert.True(lb.SelectedIndex >= 0)
-        Member(su, "BT_Open_Click", Nothing, EventArgs.Empty)
+        CType(Member(su, "BT_Open"), Button).PerformClick()
         Dim upd As clsUpdate = CType(Member(GetType(SystemUpdate), "frmUpdate"), clsUpdate)
         Assert.Contains("Test update", CType(Member(upd, "TB_Description"), TextBox).Text)
-        Member(upd, "prepare")
+        CType(Member(upd, "BT_Prepare"), Button).PerformClick()
         Return upd
     End Function
 
@@ -77,7 +89,7 @@ Public Class SystemToolsTests
         Try
             Dim upd As clsUpdate = OpenAndPrepare(zip)
             Assert.Equal(Text("status_readyForInstall"), CType(Member(upd, "TB_Status"), TextBox).Text)
-            Member(upd, "BT_UpdateNow_Click", Nothing, EventArgs.Empty)
+            CType(Member(upd, "BT_UpdateNow"), Button).PerformClick()
 
             Assert.Equal("123456789", File.ReadAllText(local & "\new.txt"))
             Assert.Single(Directory.GetDirectories(Path.GetDirectoryName(Path.GetFullPath(local)), Path.GetFileName(local) & "_*_old"))
@@ -128,26 +140,29 @@ Public Class SystemToolsTests
     End Sub
 
     <Fact>
-    Public Sub CleanupListsOldBackupsAndTempAndRemovesThem()
+    Public Sub CleanupListsOldBackupsAndTempAndRemovesTheTickedOnes()
         File.WriteAllText("\nk_test.old", New String("x"c, 3000))
         Directory.CreateDirectory("\VarioUltra_test_old")
         File.WriteAllText("\VarioUltra_test_old\a.txt", New String("x"c, 2048))
         Directory.CreateDirectory("\Temp\cleanuptest")
         Try
             Dim cl As Object = Member(GetType(SystemTools), "TheCleanup")
-            Member(cl, "ShowMe")
+            MenuClick("Cleanup memory")
             Assert.Contains("kB", CType(Member(cl, "TB_Info"), TextBox).Text)
-            For Each cb As String In New String() {"CB_OsBackups", "CB_SoftwareBackups", "CB_Temp"}
+            Assert.True(CType(Member(cl, "CB_Temp"), CheckBox).Enabled)
+            ' Temp is left alone here: other parts' tests may be using it at the same time.
+            For Each cb As String In New String() {"CB_OsBackups", "CB_SoftwareBackups"}
                 Assert.True(CType(Member(cl, cb), CheckBox).Enabled)
-                CType(Member(cl, cb), CheckBox).Checked = True
+                Click(CType(Member(cl, cb), CheckBox))
             Next
-            Member(cl, "cleanupNow")
+            CType(Member(cl, "BT_CleanupNow"), Button).PerformClick()
 
             Assert.False(File.Exists("\nk_test.old"))
             Assert.False(Directory.Exists("\VarioUltra_test_old"))
-            Assert.False(Directory.Exists("\Temp\cleanuptest"))
+            Assert.True(Directory.Exists("\Temp\cleanuptest"))
         Finally
             File.Delete("\nk_test.old")
+            Directory.Delete("\Temp\cleanuptest")
         End Try
     End Sub
 
@@ -159,10 +174,10 @@ Public Class SystemToolsTests
         File.WriteAllText(user & "\resettest.xml", "<settings/>")
         Try
             Dim fr As Object = Member(GetType(SystemTools), "TheReset")
-            Member(fr, "ShowMe")
+            MenuClick("Reset to defaults")
             Assert.True(CType(Member(fr, "CB_BTPairings"), CheckBox).Enabled)
-            CType(Member(fr, "CB_BTPairings"), CheckBox).Checked = True
-            Member(fr, "DoReset")
+            Click(CType(Member(fr, "CB_BTPairings"), CheckBox))
+            CType(Member(fr, "BT_ResetNow"), Button).PerformClick()
 
             Assert.False(File.Exists(user & "\bt.xml"))
             Assert.True(File.Exists(user & "\resettest.xml"))

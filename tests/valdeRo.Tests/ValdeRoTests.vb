@@ -50,7 +50,7 @@ Public Class ValdeRoTests
     ''' <summary>The text of the open message box.</summary>
     Private Shared Function Message() As String
         Dim mb As Form = CType(Member(GetType(nt.StandardDialogs.MsgBox), "MsgBoxObject"), Form)
-        Return If(mb.Visible, Ctl(mb, "TbMessage").Text, "")
+        Return If(mb IsNot Nothing AndAlso mb.Visible, Ctl(mb, "TbMessage").Text, "")
     End Function
 
     Private Shared Function NewFolder() As String

@@ -34,9 +34,9 @@ namespace zenleMex.Tests
             return o.GetType().GetField(name, Flags).GetValue(o);
         }
 
-        static void Call(object o, string name)
+        static void Press(object o, string button)
         {
-            o.GetType().GetMethod(name, Flags).Invoke(o, new object[] { null, EventArgs.Empty });
+            ((Button)Get(o, button)).PerformClick();
         }
 
         /// <summary>Runs the program's timers until done holds and the status box has closed.</summary>
@@ -71,7 +71,7 @@ namespace zenleMex.Tests
             CheckBox onOff = (CheckBox)Get(form, "chkBTOnOff");
             if (!onOff.Checked) Click(onOff);
             WaitFor(() => Bluetooth.State == Bluetooth.BT_STATE.BT_STATE_UP && onOff.Enabled);
-            Call(form, "btRefresh_Click");
+            Press(form, "btRefresh");
             WaitFor(() => !(bool)Get(form, "isDescoverDevicesRunning") && Devices.Items.Count >= 3);
         }
 
@@ -102,7 +102,7 @@ namespace zenleMex.Tests
         {
             ShowAndScan();
             Device("Keyboard").Pair("0000");
-            Call(form, "btRefresh_Click");
+            Press(form, "btRefresh");
             WaitFor(() => !(bool)Get(form, "isDescoverDevicesRunning") && Devices.Items.Count >= 3);
             Assert.Equal("Keyboard in range, trusted", Devices.Items[0].ToString());
             Device("Keyboard").Unpair();
@@ -113,12 +113,12 @@ namespace zenleMex.Tests
         {
             ShowAndScan();
             Devices.SelectedIndex = Devices.Items.Cast<object>().ToList().FindIndex(i => i.ToString().StartsWith("Phone"));
-            Call(form, "btPair_Click");
+            Press(form, "btPair");
             WaitFor(() => Device("Phone").Trusted && !(bool)Get(form, "isPairInProgress"));
             Assert.Equal("1111", Device("Phone").PIN);
 
             Devices.SelectedIndex = Devices.Items.Cast<object>().ToList().FindIndex(i => i.ToString().StartsWith("Phone"));
-            Call(form, "btUnpair_Click");
+            Press(form, "btUnpair");
             Assert.False(Device("Phone").Trusted);
         }
 
@@ -133,7 +133,7 @@ namespace zenleMex.Tests
             Assert.True(dlg.Visible);
             Assert.Equal("1111", ((TextBox)Get(dlg, "tbEnterPin")).Text);
             ((TextBox)Get(dlg, "tbEnterPin")).Text = "4711";
-            Call(dlg, "btOk_Click");
+            Press(dlg, "btOk");
 
             Assert.False(dlg.Visible);
             Assert.Equal("4711", Bluetooth.Devices[0x001122334409].PIN);
@@ -144,11 +144,11 @@ namespace zenleMex.Tests
         public void RenameKeepsTheNewName()
         {
             ShowAndScan();
-            Call(form, "BT_ShowBluetoothInfo_Click");
+            Press(form, "BT_ShowBluetoothInfo");
             BTNameDlg dlg = (BTNameDlg)Get(form, "btNameDlg");
             Assert.Equal(Bluetooth.LocalName, ((TextBox)Get(dlg, "txtBTName")).Text);
             ((TextBox)Get(dlg, "txtBTName")).Text = "My note-taker";
-            Call(dlg, "btnOK_Click");
+            Press(dlg, "btnOK");
 
             Assert.Equal("My note-taker", Bluetooth.LocalName);
             Assert.False(dlg.Visible);
