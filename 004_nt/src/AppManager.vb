@@ -21,8 +21,6 @@ Public Class AppManager
         Public mi As MenuItem, section As MenuSection, key As Integer
     End Class
 
-    Private Owner As Form
-
     Public Event On_MenuItemClick(ByVal mi As MenuItem)
     Public Event On_FileOffered(ByVal SelectedFile As String, ByVal MarkedFiles As ArrayList, ByRef consumed As Boolean)
     Public Event On_GlobalKeys(ByVal ie As Keyboard.clsDeviceKeys, ByRef consumed As Boolean)
@@ -37,7 +35,6 @@ Public Class AppManager
     Public Shared Event On_FileSaved(ByVal Filename As String)
 
     Public Sub New(ByVal owner As Form)
-        Me.Owner = owner
         Instances.Add(Me)
     End Sub
 

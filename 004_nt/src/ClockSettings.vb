@@ -1,5 +1,3 @@
-Imports System.Globalization
-
 ''' <summary>
 ''' Sets the device clock and the patterns of the time and date texts (nt.DateTime).
 ''' </summary>
@@ -55,7 +53,7 @@ Friend Class ClockSettings
         Dim ok As Boolean
         Dim t As Date = DateTime.Str2Time(TB_Time.Text, ok)
         Dim d As Date
-        If Not ok OrElse Not Date.TryParseExact(TB_Date.Text.Trim, New String() {DateTime.DateTimeSettings.ShortDatePattern, datePattern}, Config.CultureInfo, DateTimeStyles.AllowWhiteSpaces, d) Then
+        If Not ok OrElse Not Date.TryParseExact(TB_Date.Text.Trim, New String() {DateTime.DateTimeSettings.ShortDatePattern, datePattern}, Config.CultureInfo, Globalization.DateTimeStyles.AllowWhiteSpaces, d) Then
             Fail(TB_Time, Strings.DateTime.Msg_CouldntSetDateTime) : Exit Sub
         End If
         Try

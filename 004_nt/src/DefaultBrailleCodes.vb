@@ -1,5 +1,3 @@
-Imports nt.BrailleCoding
-
 ''' <summary>
 ''' Chooses the default braille code of the device language for reading, writing, technical
 ''' reading and technical writing, and holds the shared settings used by text boxes and profiles.
@@ -32,12 +30,12 @@ Friend Class DefaultBrailleCodes
         FormReader.SetCancelButton(BT_Cancel)
     End Sub
 
-    Private Function Pairs() As KeyValuePair(Of ListBox, BrailleCodeDefaults)()
-        Return New KeyValuePair(Of ListBox, BrailleCodeDefaults)() { _
-            New KeyValuePair(Of ListBox, BrailleCodeDefaults)(LB_Reading, BrailleServices.ReadingDefaultCodes), _
-            New KeyValuePair(Of ListBox, BrailleCodeDefaults)(LB_Writing, BrailleServices.WritingDefaultCodes), _
-            New KeyValuePair(Of ListBox, BrailleCodeDefaults)(LB_TechReading, BrailleServices.TechnicalReadingDefaultCodes), _
-            New KeyValuePair(Of ListBox, BrailleCodeDefaults)(LB_TechWriting, BrailleServices.TechnicalWritingDefaultCodes)}
+    Private Function Pairs() As KeyValuePair(Of ListBox, BrailleCoding.BrailleCodeDefaults)()
+        Return New KeyValuePair(Of ListBox, BrailleCoding.BrailleCodeDefaults)() { _
+            New KeyValuePair(Of ListBox, BrailleCoding.BrailleCodeDefaults)(LB_Reading, BrailleCoding.BrailleServices.ReadingDefaultCodes), _
+            New KeyValuePair(Of ListBox, BrailleCoding.BrailleCodeDefaults)(LB_Writing, BrailleCoding.BrailleServices.WritingDefaultCodes), _
+            New KeyValuePair(Of ListBox, BrailleCoding.BrailleCodeDefaults)(LB_TechReading, BrailleCoding.BrailleServices.TechnicalReadingDefaultCodes), _
+            New KeyValuePair(Of ListBox, BrailleCoding.BrailleCodeDefaults)(LB_TechWriting, BrailleCoding.BrailleServices.TechnicalWritingDefaultCodes)}
     End Function
 
     ''' <summary>
@@ -46,12 +44,12 @@ Friend Class DefaultBrailleCodes
     ''' </summary>
     Friend Overloads Sub Show()
         Dim lang As String = Config.CultureInfo.TwoLetterISOLanguageName
-        For Each p As KeyValuePair(Of ListBox, BrailleCodeDefaults) In Pairs()
+        For Each p As KeyValuePair(Of ListBox, BrailleCoding.BrailleCodeDefaults) In Pairs()
             p.Key.Items.Clear()
-            For Each ci As BrailleCodeObject In BrailleServices.AllBrailleCodes
+            For Each ci As BrailleCoding.BrailleCodeObject In BrailleCoding.BrailleServices.AllBrailleCodes
                 If ci(p.Value.SuitabilityType) AndAlso (ci.IsInvariantCulture OrElse ci.TwoLetterISOLanguageName = lang) Then p.Key.Items.Add(ci)
             Next
-            Dim current As BrailleCodeObject = p.Value.FindSuitableCode(lang)
+            Dim current As BrailleCoding.BrailleCodeObject = p.Value.FindSuitableCode(lang)
             If Not current Is Nothing AndAlso p.Key.Items.Contains(current) Then
                 p.Key.SelectedItem = current
             ElseIf p.Key.Items.Count > 0 Then
@@ -67,9 +65,9 @@ Friend Class DefaultBrailleCodes
 
     Private Sub BT_OK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BT_OK.Click
         ' Add replaces the list's entry of the same language; Backup writes BrailleCodes.xml.
-        For Each p As KeyValuePair(Of ListBox, BrailleCodeDefaults) In Pairs()
+        For Each p As KeyValuePair(Of ListBox, BrailleCoding.BrailleCodeDefaults) In Pairs()
             If Not p.Key.SelectedItem Is Nothing Then
-                p.Value.Add(CType(p.Key.SelectedItem, BrailleCodeObject))
+                p.Value.Add(CType(p.Key.SelectedItem, BrailleCoding.BrailleCodeObject))
                 p.Value.Backup()
             End If
         Next

@@ -1,5 +1,6 @@
 ''' <summary>
-''' Hands the one audio output to the channels that request it. The channel with the highest
+''' Hands the one audio output to the channels that request it (players report their end from
+''' other threads, so every call takes the lock). The channel with the highest
 ''' priority plays; among equal priorities the oldest one. A channel that loses the output is
 ''' paused and gets it back later. Channels are driven through their Audio.clsAudioIfc.
 ''' </summary>
@@ -22,13 +23,15 @@ Public Class clsAudioManager
     ''' <summary>Returns the channel number (never 0). The channel may already be started on return.</summary>
     Public Function request(ByVal ifc As Audio.clsAudioIfc, ByVal priority As Audio.enPriority, ByVal unerasable As Boolean, _
                             ByVal SpeakVolumeChanges As Boolean, Optional ByVal cookie As Object = Nothing) As Integer
-        Dim c As New clsChannel
-        LastNum += 1
-        c.num = LastNum : c.ifc = ifc : c.pri = priority : c.unerasable = unerasable
-        c.SpeakVolumeChanges = SpeakVolumeChanges : c.cookie = cookie
-        Channels.Add(c)
-        schedule()
-        Return c.num
+        SyncLock Channels
+            Dim c As New clsChannel
+            LastNum += 1
+            c.num = LastNum : c.ifc = ifc : c.pri = priority : c.unerasable = unerasable
+            c.SpeakVolumeChanges = SpeakVolumeChanges : c.cookie = cookie
+            Channels.Add(c)
+            schedule()
+            Return c.num
+        End SyncLock
     End Function
 
     ''' <summary>
@@ -36,11 +39,13 @@ Public Class clsAudioManager
     ''' a pause or stop request while it was not playing) and waits for its turn.
     ''' </summary>
     Public Sub released(ByVal num As Integer, ByVal complete As Boolean)
-        Dim c As clsChannel = Channels.Find(Function(x) x.num = num)
-        If c Is Nothing Then Return
-        If complete Then Channels.Remove(c)
-        If c Is Active Then Active = Nothing
-        schedule()
+        SyncLock Channels
+            Dim c As clsChannel = Channels.Find(Function(x) x.num = num)
+            If c Is Nothing Then Return
+            If complete Then Channels.Remove(c)
+            If c Is Active Then Active = Nothing
+            schedule()
+        End SyncLock
     End Sub
 
     ''' <summary>
@@ -48,32 +53,40 @@ Public Class clsAudioManager
     ''' set.
     ''' </summary>
     Public Sub kill(ByVal pri As Audio.enPriority, ByVal alsoUnerasable As Boolean)
-        For Each c As clsChannel In Channels.FindAll(Function(x) x.pri <= pri AndAlso (alsoUnerasable OrElse Not x.unerasable))
-            Channels.Remove(c)
-            If c Is Active Then
-                Active = Nothing
-                c.ifc._stop(c.num)
-            Else
-                c.ifc.note_del(c.num)
-            End If
-        Next
-        schedule()
+        SyncLock Channels
+            For Each c As clsChannel In Channels.FindAll(Function(x) x.pri <= pri AndAlso (alsoUnerasable OrElse Not x.unerasable))
+                Channels.Remove(c)
+                If c Is Active Then
+                    Active = Nothing
+                    c.ifc._stop(c.num)
+                Else
+                    c.ifc.note_del(c.num)
+                End If
+            Next
+            schedule()
+        End SyncLock
     End Sub
 
     Public Sub SetSpeakVolumeChanges(ByVal num As Integer, ByVal [on] As Boolean)
-        Dim c As clsChannel = Channels.Find(Function(x) x.num = num)
-        If c IsNot Nothing Then c.SpeakVolumeChanges = [on]
+        SyncLock Channels
+            Dim c As clsChannel = Channels.Find(Function(x) x.num = num)
+            If c IsNot Nothing Then c.SpeakVolumeChanges = [on]
+        End SyncLock
     End Sub
 
     ''' <summary>False while the playing channel wants no spoken volume changes (e.g. music).</summary>
     Public Function SpeakVolumeChanges() As Boolean
-        Return Active Is Nothing OrElse Active.SpeakVolumeChanges
+        SyncLock Channels
+            Return Active Is Nothing OrElse Active.SpeakVolumeChanges
+        End SyncLock
     End Function
 
     ''' <summary>The device may lose its volume in a suspend; it is set again and the queue goes on.</summary>
     Public Sub init_after_suspend()
-        Audio.Mixer.init()
-        schedule()
+        SyncLock Channels
+            Audio.Mixer.init()
+            schedule()
+        End SyncLock
     End Sub
 
     ''' <summary>
@@ -105,10 +118,13 @@ Public Class clsAudioManager
     End Sub
 End Class
 
-''' <summary>A silent channel of the audio manager: it holds the output for a time, e.g. between two sounds.</summary>
+''' <summary>
+''' A silent channel of the audio manager: it holds the output for a time, e.g. between two sounds.
+''' Its end comes from a thread timer, like the end of a sound from the player.
+''' </summary>
 Public Class clsAudioPause
     Private WithEvents ifc As New Audio.clsAudioIfc
-    Private WithEvents Tmr As New Timer
+    Private Tmr As New Threading.Timer(AddressOf Tmr_Tick)
     Private Items As New List(Of clsItem)
     Private Running As clsItem = Nothing
 
@@ -121,11 +137,16 @@ Public Class clsAudioPause
     Public Sub pause(ByVal time As Integer, ByVal finished As Audio.Callback, ByVal unerasable As Boolean, ByVal cookie As Object)
         Dim it As New clsItem
         it.time = time : it.finished = finished : it.cookie = cookie
-        Items.Add(it)
+        SyncLock Items
+            Items.Add(it)
+        End SyncLock
         Dim n As Integer = ifc.request(Audio.enPriority.NORMAL, unerasable, True, it)
-        If it.num = 0 Then it.num = n
+        SyncLock Items
+            If it.num = 0 Then it.num = n
+        End SyncLock
     End Sub
 
+    ''' <summary>An item that starts during its own request has no number yet and takes this one.</summary>
     Private Function get_item(ByVal num As Integer) As clsItem
         Dim it As clsItem = Items.Find(Function(x) x.num = num)
         If it Is Nothing Then it = Items.Find(Function(x) x.num = 0)
@@ -134,33 +155,45 @@ Public Class clsAudioPause
     End Function
 
     Private Sub ifc_StartAud(ByVal num As Integer) Handles ifc.StartAud
-        Running = get_item(num)
-        If Running Is Nothing Then ifc.released(num, True) : Return
-        Tmr.Interval = Math.Max(1, Running.time)
-        Tmr.Enabled = True
+        SyncLock Items
+            Running = get_item(num)
+            If Running IsNot Nothing Then Tmr.Change(Math.Max(1, Running.time), Threading.Timeout.Infinite) : Return
+        End SyncLock
+        ifc.released(num, True)
     End Sub
 
     ''' <summary>An interrupted pause gives up the output and starts again from the beginning later.</summary>
     Private Sub ifc_PauseAud(ByVal num As Integer) Handles ifc.PauseAud
-        If Running IsNot Nothing AndAlso Running.num = num Then Tmr.Enabled = False : Running = Nothing
+        StopRunning(num, False)
         ifc.released(num, False)
     End Sub
 
     Private Sub ifc_StopAud(ByVal num As Integer) Handles ifc.StopAud
-        If Running IsNot Nothing AndAlso Running.num = num Then Tmr.Enabled = False : Running = Nothing
-        Items.RemoveAll(Function(x) x.num = num)
+        StopRunning(num, True)
     End Sub
 
     Private Sub ifc_note_delete(ByVal num As Integer) Handles ifc.note_delete
-        Items.RemoveAll(Function(x) x.num = num)
+        StopRunning(num, True)
     End Sub
 
-    Private Sub Tmr_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles Tmr.Tick
-        Tmr.Enabled = False
-        Dim it As clsItem = Running
-        If it Is Nothing Then Return
-        Running = Nothing
-        Items.Remove(it)
+    Private Sub StopRunning(ByVal num As Integer, ByVal remove As Boolean)
+        SyncLock Items
+            If Running IsNot Nothing AndAlso Running.num = num Then
+                Tmr.Change(Threading.Timeout.Infinite, Threading.Timeout.Infinite)
+                Running = Nothing
+            End If
+            If remove Then Items.RemoveAll(Function(x) x.num = num)
+        End SyncLock
+    End Sub
+
+    Private Sub Tmr_Tick(ByVal state As Object)
+        Dim it As clsItem
+        SyncLock Items
+            it = Running
+            If it Is Nothing Then Return
+            Running = Nothing
+            Items.Remove(it)
+        End SyncLock
         ifc.released(it.num, True)
         If it.finished IsNot Nothing Then it.finished(it.cookie)
     End Sub

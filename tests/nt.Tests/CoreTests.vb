@@ -57,11 +57,14 @@ Public Class CoreTests
     Public Sub AnApplicationCanRefuseTheSuspend()
         Dim am As New nt.AppManager(New Form)
         Dim asked As Boolean = False
-        AddHandler am.On_RequestSuspend, Sub(ByRef deny As Boolean)
-                                             asked = True
-                                             deny = True
-                                         End Sub
-        Assert.False(nt.Suspend.doSuspend())
+        Dim h As nt.AppManager.On_RequestSuspendEventHandler = Sub(ByRef deny As Boolean)
+                                                                    asked = True
+                                                                    deny = True
+                                                                End Sub
+        AddHandler am.On_RequestSuspend, h
+        Dim suspended As Boolean = nt.Suspend.doSuspend()
+        RemoveHandler am.On_RequestSuspend, h
+        Assert.False(suspended)
         Assert.True(asked)
     End Sub
 
@@ -131,6 +134,19 @@ Public Class CoreTests
         Assert.Equal({"speech start"}, speech.log.ToArray())
         nt.Audio.Manager.kill(nt.Audio.enPriority.BACKGROUND, False)
         Assert.True(nt.Audio.Manager.SpeakVolumeChanges())
+    End Sub
+
+    <Fact>
+    Public Sub APauseHoldsTheOutputThenHandsItOn()
+        nt.Audio.Manager = New nt.clsAudioManager
+        Dim done As New Threading.ManualResetEvent(False)
+        Dim after As New Channel("after")
+        Dim p As New nt.clsAudioPause
+        p.pause(50, Sub(cookie) done.Set(), False, Nothing)
+        after.ifc.request(nt.Audio.enPriority.NORMAL, False, True)
+        Assert.Empty(after.log)
+        Assert.True(done.WaitOne(3000))
+        Assert.Equal({"after start"}, after.log.ToArray())
     End Sub
 
 End Class

@@ -5,16 +5,17 @@ Imports K = nt.NT_keys
 ''' <summary>FormReader: braille line, device and PC keys, menus, messages, localization and user data.</summary>
 Public Class FormReaderTests
     Private Shared Line As String = ""
+    Private Shared Watched As nt.Braille.clsBrlOutDev
 
     Shared Sub New()
-        nt.Config.init()
-        nt.Braille.init()
-        nt.Strings.init()
-        nt.BrailleCoding.BrailleServices.init()
-        nt.Keyboard.settings = New nt.Keyboard.KeyboardSettings
-        nt.Keyboard.Commands = New nt.Keyboard.clsCommands
-        nt.FormReader.Init()
-        AddHandler nt.Braille.BrlDev_intern.NewData, Sub(txt, c, ms, ml) Line = txt.Trim()
+        MenuProgram.Start()
+    End Sub
+
+    ''' <summary>Line follows what the program puts on the braille line.</summary>
+    Private Shared Sub Watch()
+        If Watched Is nt.Braille.BrlDev_intern Then Return
+        Watched = nt.Braille.BrlDev_intern
+        AddHandler Watched.NewData, Sub(txt, c, ms, ml) Line = txt.Trim()
     End Sub
 
     Private Shared Sub Press(ByVal k As K)
@@ -50,6 +51,7 @@ Public Class FormReaderTests
 
     <Fact>
     Public Sub TheMenuIsWalkedAndRunByDeviceKeys()
+        Watch()
         Dim clicked As New List(Of String)
         Dim f As Form = MenuForm(clicked)
         Dim fr As New nt.FormReader(f, False)
@@ -72,6 +74,7 @@ Public Class FormReaderTests
 
     <Fact>
     Public Sub ASettingsFormIsWorkedByDeviceKeys()
+        Watch()
         Dim before As Boolean = nt.MessageSettings.settings.ShowHints
         Dim f As New nt.MessageSettings
         f.Show()
@@ -92,6 +95,7 @@ Public Class FormReaderTests
 
     <Fact>
     Public Sub MessageBoxesAnswerTheirCallbacks()
+        Watch()
         Dim answer As DialogResult = DialogResult.None
         nt.StandardDialogs.MsgBox.Show("save?", nt.StandardDialogs.MsgBox.enButtons.YesNo, nt.StandardDialogs.MsgBox.enDefaultBt.BtYes, Sub(r) answer = r)
         Assert.Contains("save?", Line)
@@ -107,6 +111,7 @@ Public Class FormReaderTests
 
     <Fact>
     Public Sub AHintShowsAndGoes()
+        Watch()
         Dim f As New Form
         f.Controls.Add(New Button With {.Text = "&go"})
         Dim fr As New nt.FormReader(f, False)
@@ -125,6 +130,7 @@ Public Class FormReaderTests
 
     <Fact>
     Public Sub ThePcKeyboardWorksMenuAndForm()
+        Watch()
         Dim clicked As New List(Of String)
         Dim m As Form = MenuForm(clicked)
         Dim mr As New nt.FormReader(m, False)
@@ -162,6 +168,7 @@ Public Class FormReaderTests
 
     <Fact>
     Public Sub UserDataComesBackIncludingSharedFields()
+        Watch()
         Dim s As New Sample With {.Name = "b", .Mode = nt.Config.enUI_Style.conversational}
         Sample.Volume = 7
         Sample.Loud = True
@@ -185,6 +192,7 @@ Public Class FormReaderTests
 
     <Fact>
     Public Sub LocalizedTextsReplaceOnlyWhatTheFileHolds()
+        Watch()
         IO.File.WriteAllText(nt.Strings.Pathes.Localize(-1) & "\FormReaderLoc.xml", "<configuration><Texts><Greeting>hallo</Greeting></Texts></configuration>")
         Dim t As New Texts
         nt.FormReader.LocalizeStrings_Shared(t, "FormReaderLoc.xml", "", Nothing)

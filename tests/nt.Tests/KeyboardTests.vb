@@ -1,5 +1,3 @@
-Imports System.Windows.Forms
-
 ''' <summary>Keys typed on the device stand-in, through the program's key chain to the focused text box.</summary>
 Public Class KeyboardTests
 
@@ -7,26 +5,24 @@ Public Class KeyboardTests
         MenuProgram.Start()
     End Sub
 
-    Private Shared Sub Pump(ByVal ms As Integer)
-        Dim until As Date = Date.Now.AddMilliseconds(ms)
-        While Date.Now < until
-            Application.DoEvents()
-            Threading.Thread.Sleep(10)
-        End While
-    End Sub
-
     ''' <summary>Types the lines on the stand-in into the cursor dialog's dots box and returns its text.</summary>
     Private Shared Function Typed(ByVal ParamArray lines() As String) As String
-        Dim f As New nt.BrailleCursor
-        f.Show(nt.Braille.clsBrlOutDev.enCursorMode.read)
+        Dim f As nt.BrailleCursor = Nothing
+        UI(Sub()
+               f = New nt.BrailleCursor
+               f.Show(nt.Braille.clsBrlOutDev.enCursorMode.read)
+           End Sub)
         Pump(300)
-        f.TB_Dots.Text = ""
+        UI(Sub() f.TB_Dots.Text = "")
         For Each l As String In lines
-            Assert.True(VarioLib.VarioUltraInputEx.Input(l))
+            UI(Sub() Assert.True(VarioLib.VarioUltraInputEx.Input(l)))
             Pump(600)
         Next
-        Dim text As String = f.TB_Dots.Text
-        f.Close()
+        Dim text As String = Nothing
+        UI(Sub()
+               text = f.TB_Dots.Text
+               f.Close()
+           End Sub)
         Return text
     End Function
 
@@ -61,11 +57,13 @@ Public Class KeyboardTests
 
     <Fact>
     Public Sub KeyboardOneHandSavesTheKeyFunctions()
-        Dim f As New nt.KeyboardOneHand
-        f.Show()
-        f.LB_B7.SelectedIndex = nt.KeyboardOneHand.KeyFunctions.ignore
-        f.TB_Timeout.Text = "2500"
-        f.BT_OK.PerformClick()
+        UI(Sub()
+               Dim f As New nt.KeyboardOneHand
+               f.Show()
+               f.LB_B7.SelectedIndex = nt.KeyboardOneHand.KeyFunctions.ignore
+               f.TB_Timeout.Text = "2500"
+               f.BT_OK.PerformClick()
+           End Sub)
         Dim saved As New nt.KeyboardOneHand.OneHand_Settings
         nt.FormReader.ReadUserData(saved, "Pronto.xml", "KeyboardOneHand")
         nt.KeyboardOneHand.settings.B7 = nt.KeyboardOneHand.KeyFunctions.B78

@@ -1,14 +1,33 @@
-Imports System.Windows.Forms
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
-''' Starts the program's parts as Loader.LoadPronto does, up to the main menu, once per test run;
-''' the device folder gets the program's braille tables and localize files.
+''' Starts the program's parts as Loader.LoadPronto does, up to the main menu, once per test run,
+''' on a thread of their own; the tests hand their steps to that thread (UI) and let its timers run
+''' for a while (Pump), so the program runs as in its message loop but only while a test asks. The
+''' device folder gets the program's braille tables and localize files.
 ''' </summary>
 Friend Module MenuProgram
-    Private started As Boolean = False
+    Private work As Collections.Concurrent.BlockingCollection(Of Action) = Nothing
+
+    Private Sub StartProgram()
+        nt.Globals.err_file = New nt.clsErrorFile("errorlog.txt")
+        nt.Config.init()
+        nt.clsXMLCfgFile.init_defaults()
+        nt.Braille.init()
+        nt.Strings.init()
+        nt.DateTime.init()
+        nt.Globals.init()
+        nt.BrailleCoding.BrailleServices.init()
+        nt.Audio.init()
+        nt.FormReader.Init()
+        nt.Keyboard.init()
+        nt.Power.init()
+        nt.Globals.ProntoMenu = New nt.ProntoMainMenu()
+    End Sub
+
     Friend Sub Start()
         SyncLock GetType(MenuProgram)
-            If started Then Return
+            If work IsNot Nothing Then Return
             Dim here As String = AppDomain.CurrentDomain.BaseDirectory
             Dim bin As String = IO.Path.GetFullPath(IO.Path.Combine(here, "../../../../bin"))
             For Each d As String In New String() {"Braille", "Localize", "KeySim"}
@@ -16,69 +35,116 @@ Friend Module MenuProgram
                     Microsoft.VisualBasic.FileIO.FileSystem.CopyDirectory(IO.Path.Combine(bin, d), IO.Path.Combine(here, d))
                 End If
             Next
-            nt.Globals.err_file = New nt.clsErrorFile("errorlog.txt")
-            nt.Config.init()
-            nt.clsXMLCfgFile.init_defaults()
-            nt.Braille.init()
-            nt.Strings.init()
-            nt.DateTime.init()
-            nt.Globals.init()
-            nt.BrailleCoding.BrailleServices.init()
-            nt.Audio.init()
-            nt.FormReader.Init()
-            nt.Keyboard.init()
-            nt.Power.init()
-            nt.Globals.ProntoMenu = New nt.ProntoMainMenu()
-            started = True
+            work = New Collections.Concurrent.BlockingCollection(Of Action)
+            Dim t As New Threading.Thread(Sub()
+                                              For Each a As Action In work.GetConsumingEnumerable()
+                                                  a()
+                                              Next
+                                          End Sub)
+            t.IsBackground = True
+            t.SetApartmentState(Threading.ApartmentState.STA)
+            t.Start()
+            UI(AddressOf StartProgram)
         End SyncLock
+    End Sub
+
+    ''' <summary>Runs a step of a test on the program's thread; its exceptions come back here.</summary>
+    Friend Sub UI(ByVal a As Action)
+        Start()
+        Dim err As Exception = Nothing
+        Dim done As New Threading.ManualResetEvent(False)
+        work.Add(Sub()
+                     Try
+                         a()
+                     Catch ex As Exception
+                         err = ex
+                     End Try
+                     done.Set()
+                 End Sub)
+        done.WaitOne()
+        If err IsNot Nothing Then Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(err).Throw()
+    End Sub
+
+    ''' <summary>Lets the program's timers and messages run for ms milliseconds.</summary>
+    Friend Sub Pump(ByVal ms As Integer)
+        UI(Sub()
+               Dim until As Date = Date.Now.AddMilliseconds(ms)
+               While Date.Now < until
+                   Windows.Forms.Application.DoEvents()
+                   Threading.Thread.Sleep(10)
+               End While
+           End Sub)
     End Sub
 End Module
 
-''' <summary>One test per settings screen of the main menu: change a value, OK, the program and the user XML hold it.</summary>
+''' <summary>One test per screen of the main menu: change a value, OK, the program and the user XML hold it.</summary>
 Public Class MenuTests
-
-    Private Shared Function UserXml(ByVal file As String) As String
-        Return IO.File.ReadAllText(nt.Strings.Pathes.User & "\" & file)
-    End Function
 
     Shared Sub New()
         MenuProgram.Start()
     End Sub
 
+    Private Shared Function UserXml(ByVal file As String) As String
+        Return IO.File.ReadAllText(nt.Strings.Pathes.User & "\" & file)
+    End Function
+
+    <Fact>
+    Public Sub SettingsItemsOpenTheirScreens()
+        UI(Sub()
+               Dim m As nt.ProntoMainMenu = nt.Globals.ProntoMenu
+               Dim items As New Dictionary(Of Windows.Forms.MenuItem, String) From {
+                   {m.MI_BrlCursorRead, "BrailleCursor"}, {m.MI_BrlDefaultCodes, "DefaultBrailleCodes"},
+                   {m.MI_BrlStandardTables, "BrailleTables"}, {m.MI_Accelerators, "Accelerators"},
+                   {m.MI_Button, "ControlsPresentation"}, {m.MI_DateTime, "ClockSettings"},
+                   {m.MI_AutoSuspend, "AutoSuspendSettings"}, {m.MI_Memory, "RAM"}, {m.MI_DebugAlarms, "frmAlarmDebugWindow"}}
+               For Each kv As KeyValuePair(Of Windows.Forms.MenuItem, String) In items
+                   kv.Key.PerformClick()
+                   Dim shown As Windows.Forms.Form = Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form)().FirstOrDefault(Function(f) f.GetType.Name = kv.Value AndAlso f.Visible)
+                   Assert.True(shown IsNot Nothing, kv.Value)
+                   shown.Hide()
+               Next
+           End Sub)
+    End Sub
+
     <Fact>
     Public Sub BrailleCursorOkStoresTheEditCursor()
-        Dim f As New nt.BrailleCursor
-        f.Show(nt.Braille.clsBrlOutDev.enCursorMode.edit)
-        f.TB_Dots.Text = "1 2 7"
-        f.TB_Interval.Text = "700"
-        f.BT_OK.PerformClick()
+        UI(Sub()
+               Dim f As New nt.BrailleCursor
+               f.Show(nt.Braille.clsBrlOutDev.enCursorMode.edit)
+               f.TB_Dots.Text = "1 2 7"
+               f.TB_Interval.Text = "700"
+               f.BT_OK.PerformClick()
+               Assert.False(f.Visible)
+           End Sub)
         Assert.Equal(67, nt.Braille.BrailleSettings.EditCursor_Dots)
         Assert.Contains("<EditCursor_Interval>700</EditCursor_Interval>", UserXml("Pronto.xml"))
-        Assert.False(f.Visible)
     End Sub
 
     <Fact>
     Public Sub BrailleCursorRejectsAnIntervalOutOfRange()
-        Dim f As New nt.BrailleCursor
-        f.Show(nt.Braille.clsBrlOutDev.enCursorMode.read)
         Dim before As Integer = nt.Braille.BrailleSettings.ReadCursor_Interval
-        f.TB_Interval.Text = "50"
-        f.BT_OK.PerformClick()
+        UI(Sub()
+               Dim f As New nt.BrailleCursor
+               f.Show(nt.Braille.clsBrlOutDev.enCursorMode.read)
+               f.TB_Interval.Text = "50"
+               f.BT_OK.PerformClick()
+               Assert.True(f.Visible)
+               f.Close()
+           End Sub)
         Assert.Equal(before, nt.Braille.BrailleSettings.ReadCursor_Interval)
-        Assert.True(f.Visible)
-        f.Close()
     End Sub
 
     <Fact>
     Public Sub DefaultBrailleCodesSavesItsFlags()
-        Dim f As New nt.DefaultBrailleCodes
-        f.Show()
-        f.CB_G0Warning.Checked = Not nt.DefaultBrailleCodes.settings.G0Warning
-        Dim wanted As Boolean = f.CB_G0Warning.Checked
-        f.BT_OK.PerformClick()
+        Dim wanted As Boolean = Not nt.DefaultBrailleCodes.settings.G0Warning
+        UI(Sub()
+               Dim f As New nt.DefaultBrailleCodes
+               f.Show()
+               f.CB_G0Warning.Checked = wanted
+               f.BT_OK.PerformClick()
+           End Sub)
         Assert.Equal(wanted, nt.DefaultBrailleCodes.settings.G0Warning)
-        Dim again As New nt.DefaultBrailleCodes.DefaultBrailleCodes_Settings
-        Assert.Equal(wanted, again.G0Warning)
+        Assert.Equal(wanted, New nt.DefaultBrailleCodes.DefaultBrailleCodes_Settings().G0Warning)
     End Sub
 
     <Fact>
@@ -87,91 +153,113 @@ Public Class MenuTests
         Dim old As String = nt.Braille.BrailleSettings.BrailleTableU2B
         IO.File.Copy(dir & "\" & old, dir & "\menutest.u2b", True)
         Try
-            Dim f As New nt.BrailleTables
-            f.Show(False)
-            f.LB_U2B.SelectedItem = "menutest.u2b"
-            f.BT_OK.PerformClick()
+            UI(Sub()
+                   Dim f As New nt.BrailleTables
+                   f.Show(False)
+                   f.LB_U2B.SelectedItem = "menutest.u2b"
+                   f.BT_OK.PerformClick()
+               End Sub)
             Assert.Equal("menutest.u2b", nt.Braille.BrailleSettings.BrailleTableU2B)
             Assert.Contains("<BrailleTableU2B>menutest.u2b</BrailleTableU2B>", UserXml("Pronto.xml"))
         Finally
-            nt.Braille.BrailleSettings.BrailleTableU2B = old
-            nt.Braille.SaveUserData()
+            UI(Sub()
+                   nt.Braille.BrailleSettings.BrailleTableU2B = old
+                   nt.Braille.SaveUserData()
+                   nt.Braille.UpdateTables(True)
+               End Sub)
             IO.File.Delete(dir & "\menutest.u2b")
         End Try
     End Sub
 
     <Fact>
     Public Sub AcceleratorsSavesWhetherTheyAreSpoken()
-        Dim f As New nt.Accelerators
-        f.Show()
-        f.CB_Speak.Checked = False
-        f.BT_OK.PerformClick()
-        Dim again As New nt.Accelerators.Accelerators_Settings
-        Assert.False(again.SpeakAccelerators)
+        UI(Sub()
+               Dim f As New nt.Accelerators
+               f.Show()
+               f.CB_Speak.Checked = False
+               f.BT_OK.PerformClick()
+           End Sub)
+        Assert.False(New nt.Accelerators.Accelerators_Settings().SpeakAccelerators)
     End Sub
 
+    Private Shared Function Item(ByVal f As nt.ControlsPresentation, ByVal i As Integer) As nt.StandardDialogs.SelectAndSortItems.PresentationItem
+        Return CType(f.LB_Braille.Items(i), nt.StandardDialogs.SelectAndSortItems.PresentationItem)
+    End Function
+
     <Fact>
-    Public Sub ControlsPresentationHidesAnItemOfTheTemplate()
-        nt.ControlsSettings.init()
-        Dim sett As nt.ControlsSettings.Presentation = nt.ControlsSettings.CB_Settings
-        Dim f As New nt.ControlsPresentation
-        f.Show(sett)
-        ' Hide every item but _STATUS_, the mandatory one, and move it to the top.
-        For i As Integer = 0 To f.LB_Braille.Items.Count - 1
-            Dim it As nt.StandardDialogs.SelectAndSortItems.PresentationItem = CType(f.LB_Braille.Items(i), nt.StandardDialogs.SelectAndSortItems.PresentationItem)
-            f.LB_Braille.SelectedIndex = i
-            If it.Selected <> (it.Text.Trim = "_STATUS_") Then f.BT_Toggle.PerformClick()
-        Next
-        While Not CType(f.LB_Braille.Items(0), nt.StandardDialogs.SelectAndSortItems.PresentationItem).Text.StartsWith("_STATUS_")
-            f.LB_Braille.SelectedIndex = f.LB_Braille.Items.Count - 1
-            While f.LB_Braille.SelectedIndex > 0 AndAlso Not f.LB_Braille.SelectedItem.ToString.Contains(nt.ControlsSettings.PlaceholderNames._STATUS_)
-                f.LB_Braille.SelectedIndex -= 1
-            End While
-            f.BT_Up.PerformClick()
-        End While
-        f.BT_OK.PerformClick()
+    Public Sub ControlsPresentationHidesAndMovesItems()
+        Dim sett As nt.ControlsSettings.Presentation = Nothing
+        UI(Sub()
+               nt.ControlsSettings.init()
+               sett = nt.ControlsSettings.CB_Settings
+               Dim f As New nt.ControlsPresentation
+               f.Show(sett)
+               ' Only _STATUS_ (the mandatory item) stays shown, and it moves to the top.
+               For i As Integer = 0 To f.LB_Braille.Items.Count - 1
+                   f.LB_Braille.SelectedIndex = i
+                   If Item(f, i).Selected <> Item(f, i).Text.StartsWith("_STATUS_") Then f.BT_Toggle.PerformClick()
+               Next
+               Dim s As Integer = Enumerable.Range(0, f.LB_Braille.Items.Count).First(Function(i) Item(f, i).Text.StartsWith("_STATUS_"))
+               f.LB_Braille.SelectedIndex = s
+               For i As Integer = 1 To s
+                   f.BT_Up.PerformClick()
+               Next
+               f.BT_OK.PerformClick()
+           End Sub)
+        Assert.StartsWith("_STATUS_", sett.current.Braille)
         Assert.Equal("_STATUS_ ", sett.current.Braille_Template)
-        Assert.Contains("_STATUS_", UserXml("controls.xml"))
+        Assert.Contains("<Braille>_STATUS_ |u", UserXml("controls.xml"))
     End Sub
 
     <Fact>
     Public Sub ControlsPresentationKeepsTheMandatoryItem()
-        nt.ControlsSettings.init()
-        Dim sett As nt.ControlsSettings.Presentation = nt.ControlsSettings.BT_Settings
-        Dim before As String = sett.current.Braille
-        Dim f As New nt.ControlsPresentation
-        f.Show(sett)
-        For i As Integer = 0 To f.LB_Braille.Items.Count - 1
-            f.LB_Braille.SelectedIndex = i
-            If CType(f.LB_Braille.SelectedItem, nt.StandardDialogs.SelectAndSortItems.PresentationItem).Text.Contains("_LABEL_") Then f.BT_Toggle.PerformClick()
-        Next
-        f.BT_OK.PerformClick()
+        Dim sett As nt.ControlsSettings.Presentation = Nothing, before As String = Nothing
+        UI(Sub()
+               nt.ControlsSettings.init()
+               sett = nt.ControlsSettings.BT_Settings
+               before = sett.current.Braille
+               Dim f As New nt.ControlsPresentation
+               f.Show(sett)
+               For i As Integer = 0 To f.LB_Braille.Items.Count - 1
+                   f.LB_Braille.SelectedIndex = i
+                   If Item(f, i).Text.StartsWith("_LABEL_") Then f.BT_Toggle.PerformClick()
+               Next
+               f.BT_OK.PerformClick()
+               Assert.True(f.Visible)
+               f.Close()
+           End Sub)
         Assert.Equal(before, sett.current.Braille)
-        Assert.True(f.Visible)
-        f.Close()
     End Sub
 
     <Fact>
     Public Sub ClockSettingsSetsTheClockAndThePatterns()
-        Dim f As New nt.ClockSettings
-        f.Show()
-        f.TB_TimePattern.Text = "H.mm"
-        f.TB_Time.Text = "7:05"
-        f.TB_Date.Text = nt.DateTime.Date2Str(New Date(2031, 3, 4))
-        f.BT_OK.PerformClick()
-        Assert.Equal("H.mm", nt.DateTime.DateTimeSettings.ShortTimePattern)
-        Assert.Equal(New Date(2031, 3, 4), nt.DateTime.GetLocalTime().Date)
-        Assert.Equal("7.05", nt.DateTime.Time2HMStr(nt.DateTime.GetLocalTime()))
-        Assert.Contains("<ShortTimePattern>H.mm</ShortTimePattern>", UserXml("Pronto.xml"))
+        Dim today As Date = nt.DateTime.GetLocalTime().Date
+        Try
+            UI(Sub()
+                   Dim f As New nt.ClockSettings
+                   f.Show()
+                   f.TB_TimePattern.Text = "H.mm"
+                   f.TB_Time.Text = "7:05"
+                   f.TB_Date.Text = nt.DateTime.Date2Str(today.AddDays(1))
+                   f.BT_OK.PerformClick()
+               End Sub)
+            Assert.Equal(today.AddDays(1), nt.DateTime.GetLocalTime().Date)
+            Assert.Equal("7.05", nt.DateTime.Time2HMStr(nt.DateTime.GetLocalTime()))
+            Assert.Contains("<ShortTimePattern>H.mm</ShortTimePattern>", UserXml("Pronto.xml"))
+        Finally
+            VarioLib.Clock.LocalTime = Date.Now
+        End Try
     End Sub
 
     <Fact>
     Public Sub AutoSuspendSettingsStoresTheMinutes()
-        Dim f As New nt.AutoSuspendSettings
-        f.Show()
-        f.CB_AutoPowerOff.Checked = True
-        f.TB_Minutes.Text = "25"
-        f.BT_OK.PerformClick()
+        UI(Sub()
+               Dim f As New nt.AutoSuspendSettings
+               f.Show()
+               f.CB_AutoPowerOff.Checked = True
+               f.TB_Minutes.Text = "25"
+               f.BT_OK.PerformClick()
+           End Sub)
         Assert.Equal(25, nt.Power.PowerSettings.AutoPowerOffMinutes)
         Assert.Contains("<AutoPowerOffMinutes>25</AutoPowerOffMinutes>", UserXml("Pronto.xml"))
     End Sub
@@ -179,50 +267,61 @@ Public Class MenuTests
     <Fact>
     Public Sub VersionsShowsWhatTheLoaderGathered()
         IO.File.WriteAllText("VersionInfo.txt", "Notetaker.exe Version=9.8.7.6" & vbNewLine, System.Text.Encoding.Default)
-        Dim f As New nt.Versions
-        f.Show()
-        Assert.Contains("9.8.7.6", f.TB_Versions.Text)
-        f.BT_OK.PerformClick()
+        Dim text As String = Nothing
+        UI(Sub()
+               Dim f As New nt.Versions
+               f.Show()
+               text = f.TB_Versions.Text
+               f.BT_OK.PerformClick()
+           End Sub)
+        Assert.Contains("9.8.7.6", text)
     End Sub
 
     <Fact>
     Public Sub RamShowsTheMemoryInUse()
-        Dim f As New nt.RAM
-        f.Show()
-        Assert.Contains("working set", f.TB_Memory.Text)
-        f.BT_OK.PerformClick()
+        Dim text As String = Nothing
+        UI(Sub()
+               Dim f As New nt.RAM
+               f.Show()
+               text = f.TB_Memory.Text
+               f.BT_OK.PerformClick()
+           End Sub)
+        Assert.Contains("working set", text)
     End Sub
 
     <Fact>
     Public Sub AlarmDebugWindowShowsADueAlarm()
-        Dim cb As nt.AlarmManager.AlarmCallback = Sub(items)
-                                                  End Sub
-        nt.AlarmManager.BeginUpdate()
-        nt.AlarmManager.SetAlarm(nt.DateTime.GetLocalTime().AddMinutes(-1), cb, Nothing)
-        Dim f As New nt.frmAlarmDebugWindow
-        f.Show()
-        Dim text As String = f.TB_Alarms.Text
-        nt.AlarmManager.ClearAlarms(cb)
-        nt.AlarmManager.EndUpdate()
-        f.BT_OK.PerformClick()
+        Dim text As String = Nothing
+        UI(Sub()
+               Dim cb As nt.AlarmManager.AlarmCallback = Sub(items)
+                                                         End Sub
+               nt.AlarmManager.BeginUpdate()
+               nt.AlarmManager.SetAlarm(nt.DateTime.GetLocalTime().AddMinutes(-1), cb, Nothing)
+               Dim f As New nt.frmAlarmDebugWindow
+               f.Show()
+               text = f.TB_Alarms.Text
+               nt.AlarmManager.ClearAlarms(cb)
+               nt.AlarmManager.EndUpdate()
+               f.BT_OK.PerformClick()
+           End Sub)
         Assert.Contains("True", text)
     End Sub
 
     <Fact>
     Public Sub BDMkeySimWritesTheDeviceProperties()
-        Dim dev As New nt.BrailleDisplayMode.BTDeviceProps
         Dim btFile As String = IO.Path.GetTempFileName()
         IO.File.WriteAllText(btFile, "phone 00:11:22:33:44:55" & vbLf)
         Environment.SetEnvironmentVariable("NT_BT_DEVICES", btFile)
-        VarioLib.Bluetooth.On()
-        VarioLib.Bluetooth.DiscoverDevices()
-        dev.BTdev = VarioLib.Bluetooth.Devices.Values.First(Function(d) d.Name = "phone")
-        Dim list As New List(Of nt.BrailleDisplayMode.BTDeviceProps)
-        list.Add(dev)
-        Dim f As New nt.BDMkeySim
-        f.Show(list, 0)
-        f.TB_BrlSimDelay.Text = "120"
-        f.BT_OK.PerformClick()
+        Dim dev As New nt.BrailleDisplayMode.BTDeviceProps
+        UI(Sub()
+               VarioLib.Bluetooth.On()
+               VarioLib.Bluetooth.DiscoverDevices()
+               dev.BTdev = VarioLib.Bluetooth.Devices.Values.First(Function(d) d.Name = "phone")
+               Dim f As New nt.BDMkeySim
+               f.Show(New List(Of nt.BrailleDisplayMode.BTDeviceProps) From {dev}, 0)
+               f.TB_BrlSimDelay.Text = "120"
+               f.BT_OK.PerformClick()
+           End Sub)
         Dim again As New nt.BrailleDisplayMode.BTDeviceProps
         again.BTdev = dev.BTdev
         again.readXML()

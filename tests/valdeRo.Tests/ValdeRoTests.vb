@@ -75,6 +75,11 @@ Public Class ValdeRoTests
         Return CType(Ctl(FM, "FileList"), ListBox).Items.Cast(Of nt.FormReader.clsFileListBox.clsFileProps).Select(Function(i) i.name).ToArray
     End Function
 
+    ''' <summary>Zip events come through the caller's context, as on the program's UI thread; WaitZip pumps them.</summary>
+    Private Shared Sub OnUiContext()
+        Threading.SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext)
+    End Sub
+
     Private Shared Sub WaitZip()
         Dim t As Date = Date.Now.AddSeconds(20)
         Do
@@ -253,6 +258,7 @@ Public Class ValdeRoTests
 
     <Fact>
     Public Sub AFolderIsZippedWithAPasswordAndUnzippedAgain()
+        OnUiContext()
         Dim root As String = NewFolder()
         Directory.CreateDirectory(root & "\docs")
         File.WriteAllText(root & "\docs\a.txt", "secret")
@@ -281,6 +287,7 @@ Public Class ValdeRoTests
 
     <Fact>
     Public Sub UnzipAsksBeforeOverwritingAFile()
+        OnUiContext()
         Dim root As String = NewFolder()
         Directory.CreateDirectory(root & "\docs")
         File.WriteAllText(root & "\docs\a.txt", "zipped")
