@@ -5,7 +5,10 @@ Public Class BrailleCodingTests
     Private Const Grade2 As String = "⠠⠮ ⠓⠳⠎⠑ ⠯ ⠮ ⠡⠲" ' what liblouis' en-ueb-g2.ctb gives
 
     Shared Sub New()
+        ' The program's start order (Loader.LoadPronto).
         nt.Config.init()
+        nt.Braille.init()
+        nt.Strings.init()
         BrailleServices.init()
     End Sub
 

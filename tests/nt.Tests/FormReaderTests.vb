@@ -11,8 +11,9 @@ Public Class FormReaderTests
         MenuProgram.Start()
     End Sub
 
-    ''' <summary>Line follows what the program puts on the braille line.</summary>
+    ''' <summary>Line follows what the program puts on the braille line; a hint left by another test is ended.</summary>
     Private Shared Sub Watch()
+        If nt.FormReader.UnobtrusiveMessage.IsActive() Then nt.FormReader.UnobtrusiveMessage.PS2KeyInfo(New nt.Keyboard.clsPS2Keys(True, Keys.Escape, Nothing, False, False, False))
         If Watched Is nt.Braille.BrlDev_intern Then Return
         Watched = nt.Braille.BrlDev_intern
         AddHandler Watched.NewData, Sub(txt, c, ms, ml) Line = txt.Trim()

@@ -1,33 +1,16 @@
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
-''' Starts the program's parts as Loader.LoadPronto does, up to the main menu, once per test run,
-''' on a thread of their own; the tests hand their steps to that thread (UI) and let its timers run
-''' for a while (Pump), so the program runs as in its message loop but only while a test asks. The
-''' device folder gets the program's braille tables and localize files.
+''' Starts the program's parts as Loader.LoadPronto does, up to the main menu, once per test run.
+''' The tests run one after the other on one thread, which owns the program's forms and timers and
+''' lets them run (Pump). The device folder gets the program's braille tables and localize files.
 ''' </summary>
 Friend Module MenuProgram
-    Private work As Collections.Concurrent.BlockingCollection(Of Action) = Nothing
-
-    Private Sub StartProgram()
-        nt.Globals.err_file = New nt.clsErrorFile("errorlog.txt")
-        nt.Config.init()
-        nt.clsXMLCfgFile.init_defaults()
-        nt.Braille.init()
-        nt.Strings.init()
-        nt.DateTime.init()
-        nt.Globals.init()
-        nt.BrailleCoding.BrailleServices.init()
-        nt.Audio.init()
-        nt.FormReader.Init()
-        nt.Keyboard.init()
-        nt.Power.init()
-        nt.Globals.ProntoMenu = New nt.ProntoMainMenu()
-    End Sub
+    Private started As Boolean = False
 
     Friend Sub Start()
         SyncLock GetType(MenuProgram)
-            If work IsNot Nothing Then Return
+            If started Then Return
             Dim here As String = AppDomain.CurrentDomain.BaseDirectory
             Dim bin As String = IO.Path.GetFullPath(IO.Path.Combine(here, "../../../../bin"))
             For Each d As String In New String() {"Braille", "Localize", "KeySim"}
@@ -35,45 +18,36 @@ Friend Module MenuProgram
                     Microsoft.VisualBasic.FileIO.FileSystem.CopyDirectory(IO.Path.Combine(bin, d), IO.Path.Combine(here, d))
                 End If
             Next
-            work = New Collections.Concurrent.BlockingCollection(Of Action)
-            Dim t As New Threading.Thread(Sub()
-                                              For Each a As Action In work.GetConsumingEnumerable()
-                                                  a()
-                                              Next
-                                          End Sub)
-            t.IsBackground = True
-            t.SetApartmentState(Threading.ApartmentState.STA)
-            t.Start()
-            UI(AddressOf StartProgram)
+            nt.Globals.err_file = New nt.clsErrorFile("errorlog.txt")
+            nt.Config.init()
+            nt.clsXMLCfgFile.init_defaults()
+            nt.Braille.init()
+            nt.Strings.init()
+            nt.DateTime.init()
+            nt.Globals.init()
+            nt.BrailleCoding.BrailleServices.init()
+            nt.Audio.init()
+            nt.FormReader.Init()
+            nt.Keyboard.init()
+            nt.Power.init()
+            nt.Globals.ProntoMenu = New nt.ProntoMainMenu()
+            started = True
         End SyncLock
     End Sub
 
-    ''' <summary>Runs a step of a test on the program's thread; its exceptions come back here.</summary>
+    ''' <summary>Runs a step of a test once the program has started.</summary>
     Friend Sub UI(ByVal a As Action)
         Start()
-        Dim err As Exception = Nothing
-        Dim done As New Threading.ManualResetEvent(False)
-        work.Add(Sub()
-                     Try
-                         a()
-                     Catch ex As Exception
-                         err = ex
-                     End Try
-                     done.Set()
-                 End Sub)
-        done.WaitOne()
-        If err IsNot Nothing Then Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(err).Throw()
+        a()
     End Sub
 
     ''' <summary>Lets the program's timers and messages run for ms milliseconds.</summary>
     Friend Sub Pump(ByVal ms As Integer)
-        UI(Sub()
-               Dim until As Date = Date.Now.AddMilliseconds(ms)
-               While Date.Now < until
-                   Windows.Forms.Application.DoEvents()
-                   Threading.Thread.Sleep(10)
-               End While
-           End Sub)
+        Dim until As Date = Date.Now.AddMilliseconds(ms)
+        While Date.Now < until
+            Windows.Forms.Application.DoEvents()
+            Threading.Thread.Sleep(10)
+        End While
     End Sub
 End Module
 
