@@ -173,7 +173,7 @@ Partial Public Class FormReader
                         consumed = False
                     End If
                 ElseIf TypeOf C Is CheckBox AndAlso ie.IsCommand(.CheckBox_Toggle) Then
-                    CType(C, CheckBox).Checked = Not CType(C, CheckBox).Checked
+                    CType(C, CheckBox).CheckState = If(CType(C, CheckBox).Checked, CheckState.Unchecked, CheckState.Checked)
                 ElseIf TypeOf C Is RadioButton AndAlso ie.IsCommand(.CheckBox_Toggle) Then
                     CType(C, RadioButton).Checked = True
                 ElseIf TypeOf C Is Button AndAlso ie.IsCommand(.Button_Activate) Then
@@ -678,7 +678,7 @@ Partial Public Class FormReader
                     If e.IsMakeCode Then CType(cc.C, Button).PerformClick()
                 ElseIf e.IsCommand(.CheckBox_Toggle) AndAlso cc IsNot Nothing AndAlso TypeOf cc.C Is CheckBox Then
                     e.Handled = True
-                    If e.IsMakeCode Then CType(cc.C, CheckBox).Checked = Not CType(cc.C, CheckBox).Checked
+                    If e.IsMakeCode Then CType(cc.C, CheckBox).CheckState = If(CType(cc.C, CheckBox).Checked, CheckState.Unchecked, CheckState.Checked)
                 ElseIf cc IsNot Nothing Then
                     cc.PS2Key(e)
                 End If

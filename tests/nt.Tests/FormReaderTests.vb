@@ -25,10 +25,12 @@ Public Class FormReaderTests
         nt.FormReader.ProntoKeyInfo(ie)
     End Sub
 
-    Private Shared Sub PcKey(ByVal k As Keys, Optional ByVal ch As Char = Nothing)
-        Dim e As New nt.Keyboard.clsPS2Keys(True, k, ch, False, False, False)
-        nt.FormReader.PS2KeyInfo(e)
-        nt.FormReader.PS2KeyInfo(New nt.Keyboard.clsPS2Keys(False, k, ch, False, False, False))
+    ''' <summary>A PC key pressed and released on the active form, as X delivers it under Xvfb.</summary>
+    Private Shared Sub PcKey(ByVal k As Keys)
+        Dim f As Form = nt.FormReader.ActiveForm.pF
+        For Each ev As String In {"OnKeyDown", "OnKeyUp"}
+            GetType(Control).GetMethod(ev, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(f, {New KeyEventArgs(k)})
+        Next
     End Sub
 
     Private Shared Sub FocusOn(ByVal c As Control)
@@ -57,20 +59,23 @@ Public Class FormReaderTests
         Dim f As Form = MenuForm(clicked)
         Dim fr As New nt.FormReader(f, False)
         f.Show()
-        fr.JumpToMenuItem(f.Menu.MenuItems(0).MenuItems(0))
-        Assert.Contains("alpha", Line)
-        Assert.Contains("B9D1", Line)
-        Press(K.dot6)                       ' Menu_Next
-        Assert.Contains("beta", Line)
-        Press(K.L)                          ' Menu_ActivateItem
-        Assert.Equal({"beta"}, clicked.ToArray())
-        Dim sc As New nt.Keyboard.clsDeviceKeys
-        sc.device_keys = K.L Or K.D1
-        Dim consumed As Boolean
-        fr.check_MainMenuShortcuts(sc, consumed)
-        Assert.True(consumed)
-        Assert.Equal({"beta", "alpha"}, clicked.ToArray())
-        f.Close()
+        Try
+            fr.JumpToMenuItem(f.Menu.MenuItems(0).MenuItems(0))
+            Assert.Contains("alpha", Line)
+            Assert.Contains("B9D1", Line)
+            Press(K.dot6)                       ' Menu_Next
+            Assert.Contains("beta", Line)
+            Press(K.L)                          ' Menu_ActivateItem
+            Assert.Equal({"beta"}, clicked.ToArray())
+            Dim sc As New nt.Keyboard.clsDeviceKeys
+            sc.device_keys = K.L Or K.D1
+            Dim consumed As Boolean
+            fr.check_MainMenuShortcuts(sc, consumed)
+            Assert.True(consumed)
+            Assert.Equal({"beta", "alpha"}, clicked.ToArray())
+        Finally
+            f.Close()
+        End Try
     End Sub
 
     <Fact>
@@ -79,35 +84,45 @@ Public Class FormReaderTests
         Dim before As Boolean = nt.MessageSettings.settings.ShowHints
         Dim f As New nt.MessageSettings
         f.Show()
-        FocusOn(f.CB_Hints)
-        Press(K.R)                          ' CheckBox_Toggle
-        Assert.Contains(If(before, nt.Strings.CheckboxControl.Brl_unchecked, nt.Strings.CheckboxControl.Brl_checked), Line)
-        Press(K.L Or K.dot7 Or K.dot8)      ' cancel button
-        Assert.Equal(before, nt.MessageSettings.settings.ShowHints)
-        f.Show()
-        FocusOn(f.CB_Hints)
-        f.CB_Hints.Checked = Not before
-        Press(K.L)                          ' default button (OK)
-        Assert.Equal(Not before, nt.MessageSettings.settings.ShowHints)
-        Assert.False(f.Visible)
-        nt.MessageSettings.settings.ShowHints = before
-        nt.FormReader.WriteUserData(nt.MessageSettings.settings, "Pronto.xml", "")
+        Try
+            FocusOn(f.CB_Hints)
+            Press(K.R)                          ' CheckBox_Toggle
+            Assert.Contains(If(before, nt.Strings.CheckboxControl.Brl_unchecked, nt.Strings.CheckboxControl.Brl_checked), Line)
+            Press(K.L Or K.dot7 Or K.dot8)      ' cancel button
+            Assert.Equal(before, nt.MessageSettings.settings.ShowHints)
+            f.Show()
+            FocusOn(f.CB_Hints)
+            f.CB_Hints.Checked = Not before
+            Press(K.L)                          ' default button (OK)
+            Assert.Equal(Not before, nt.MessageSettings.settings.ShowHints)
+            Assert.False(f.Visible)
+        Finally
+            f.Close()
+            nt.MessageSettings.settings.ShowHints = before
+            nt.FormReader.WriteUserData(nt.MessageSettings.settings, "Pronto.xml", "")
+        End Try
     End Sub
 
     <Fact>
     Public Sub MessageBoxesAnswerTheirCallbacks()
         Watch()
         Dim answer As DialogResult = DialogResult.None
-        nt.StandardDialogs.MsgBox.Show("save?", nt.StandardDialogs.MsgBox.enButtons.YesNo, nt.StandardDialogs.MsgBox.enDefaultBt.BtYes, Sub(r) answer = r)
-        Assert.Contains("save?", Line)
-        Press(K.L)                          ' default button
-        Assert.Equal(DialogResult.Yes, answer)
+        Try
+            nt.StandardDialogs.MsgBox.Show("save?", nt.StandardDialogs.MsgBox.enButtons.YesNo, nt.StandardDialogs.MsgBox.enDefaultBt.BtYes, Sub(r) answer = r)
+            Assert.Contains("save?", Line)
+            Press(K.L)                          ' default button
+            Assert.Equal(DialogResult.Yes, answer)
 
-        Dim typed As String = Nothing
-        nt.StandardDialogs.InputBox.Show("name", "x", False, Sub(r As DialogResult, s As String, ByRef c As Object) typed = If(r = DialogResult.OK, s, "cancel"))
-        Press(K.dot1)                       ' braille a
-        Press(K.L)
-        Assert.Contains("a", typed)
+            Dim typed As String = Nothing
+            nt.StandardDialogs.InputBox.Show("name", "x", False, Sub(r As DialogResult, s As String, ByRef c As Object) typed = If(r = DialogResult.OK, s, "cancel"))
+            Press(K.dot1)                       ' braille a
+            Press(K.L)
+            Assert.Contains("a", typed)
+        Finally
+            For Each d As Form In Application.OpenForms.Cast(Of Form).ToList()
+                If TypeOf d Is nt.StandardDialogs.MsgBox OrElse TypeOf d Is nt.StandardDialogs.InputBox Then d.Hide()
+            Next
+        End Try
     End Sub
 
     <Fact>
@@ -117,16 +132,19 @@ Public Class FormReaderTests
         f.Controls.Add(New Button With {.Text = "&go"})
         Dim fr As New nt.FormReader(f, False)
         f.Show()
-        nt.FormReader.UnobtrusiveMessage.Show("hello", nt.StandardDialogs.MsgBox.enHintType.hint, 0, Nothing, False)
-        Assert.True(nt.FormReader.UnobtrusiveMessage.IsActive())
-        Assert.Contains("hello", Line)
-        Dim ie As New nt.Keyboard.clsDeviceKeys
-        ie.device_keys = K.dot1
-        Dim consumed As Boolean
-        nt.FormReader.UnobtrusiveMessage.ProntoKeyInfo(ie, consumed)
-        Assert.False(nt.FormReader.UnobtrusiveMessage.IsActive())
-        Assert.Contains("go", Line)
-        f.Close()
+        Try
+            nt.FormReader.UnobtrusiveMessage.Show("hello", nt.StandardDialogs.MsgBox.enHintType.hint, 0, Nothing, False)
+            Assert.True(nt.FormReader.UnobtrusiveMessage.IsActive())
+            Assert.Contains("hello", Line)
+            Dim ie As New nt.Keyboard.clsDeviceKeys
+            ie.device_keys = K.dot1
+            Dim consumed As Boolean
+            nt.FormReader.UnobtrusiveMessage.ProntoKeyInfo(ie, consumed)
+            Assert.False(nt.FormReader.UnobtrusiveMessage.IsActive())
+            Assert.Contains("go", Line)
+        Finally
+            f.Close()
+        End Try
     End Sub
 
     <Fact>
@@ -136,28 +154,31 @@ Public Class FormReaderTests
         Dim m As Form = MenuForm(clicked)
         Dim mr As New nt.FormReader(m, False)
         m.Show()
-        mr.JumpToMenuItem(m.Menu.MenuItems(0).MenuItems(0))
-        PcKey(Keys.Down)
-        Assert.Contains("beta", Line)
-        PcKey(Keys.Enter)
-        Assert.Equal({"beta"}, clicked.ToArray())
-
         Dim f As New Form
-        Dim cb As New CheckBox With {.Text = "&loud", .TabIndex = 0}
-        Dim ok As New Button With {.Text = "OK", .TabIndex = 1}
-        f.Controls.AddRange({cb, ok})
-        Dim fr As New nt.FormReader(f, False)
-        Dim okClicked As Boolean = False
-        AddHandler ok.Click, Sub() okClicked = True
-        fr.SetDefaultButton(ok)
-        f.Show()
-        fr.SetInitialFocus(cb)
-        PcKey(Keys.Space, " "c)
-        Assert.True(cb.Checked)
-        PcKey(Keys.Enter)
-        Assert.True(okClicked)
-        m.Close()
-        f.Close()
+        Try
+            mr.JumpToMenuItem(m.Menu.MenuItems(0).MenuItems(0))
+            PcKey(Keys.Down)
+            Assert.Contains("beta", Line)
+            PcKey(Keys.Enter)
+            Assert.Equal({"beta"}, clicked.ToArray())
+
+            Dim cb As New CheckBox With {.Text = "&loud", .TabIndex = 0}
+            Dim ok As New Button With {.Text = "OK", .TabIndex = 1}
+            f.Controls.AddRange({cb, ok})
+            Dim fr As New nt.FormReader(f, False)
+            Dim okClicked As Boolean = False
+            AddHandler ok.Click, Sub() okClicked = True
+            fr.SetDefaultButton(ok)
+            f.Show()
+            fr.SetInitialFocus(cb)
+            PcKey(Keys.Space)
+            Assert.True(cb.Checked)
+            PcKey(Keys.Enter)
+            Assert.True(okClicked)
+        Finally
+            m.Close()
+            f.Close()
+        End Try
     End Sub
 
     Public Class Sample
