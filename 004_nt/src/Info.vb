@@ -847,7 +847,7 @@ Namespace BrailleCoding
 
                 ' May replace LanguagesSupportedInBraille from mainmenu.xml, so the built-in
                 ' strings above are only fallbacks.
-                FormReader.LocalizeStrings_Shared(Me, "mainmenu.xml", "BrailleLanguageSupport", Nothing)
+                FormReader.LocalizeStrings_Shared(Me, "MainMenu.xml", "BrailleLanguageSupport", Nothing)
 
                 ' build list of languages
                 GenerateLanguageList()
