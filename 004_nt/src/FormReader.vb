@@ -715,7 +715,7 @@ Partial Public Class FormReader
         ElseIf k = Keys.Space Then
             ch = " "c
         End If
-        Dim ps As New Keyboard.clsPS2Keys(make, e.KeyData, ch, False, False, False)
+        Dim ps As New Keyboard.clsPS2Keys(make, e.KeyData, ch, make AndAlso k = Keys.LWin, make AndAlso k = Keys.RWin, False)
         InFormKey = True
         Try
             Keyboard.SendKeystroke(ps)

@@ -334,9 +334,9 @@ Public Class IOProfiles
         Public Shared Sub Load()
             List.Clear()
             For i As Integer = 1 To 8
-                ' Each slot starts as an empty profile carrying its 1-based number, and the stored
-                ' values are then read into it.
-                Dim p As New IOProfileSettings(i, True)
+                ' Each slot starts as a profile carrying its 1-based number (empty unless a name is
+                ' stored), and the stored values are then read into it.
+                Dim p As New IOProfileSettings(i, clsXMLCfgFile.GetUserXmlFile(XML_File).GetConfigInfoStr("Profile_" & i.ToString, "Name", "") = "")
                 nt.FormReader.ReadUserData(p, XML_File, "Profile_" & i.ToString)
                 List.Add(p)
             Next

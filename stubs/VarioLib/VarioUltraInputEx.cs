@@ -2,7 +2,9 @@
 // This file: the device's keys and switches. A background thread reads standard input, one chord a line in the
 // notation the program prints for chords (Keyboard.clsDeviceKeys.DeviceKeyString), e.g. "B9123" (left thumb with
 // dots 1 2 3), "S3 600" (system key 3 held 600 ms), "W5", "D12", "R", "P7" (routing key over cell 7); and "mode on",
-// "lock off", "connect BT1 name", "disconnect USB", "pairing 00:11:22:33:44:55". Input(line) does the same for tests.
+// "lock off", "connect BT1 name", "disconnect USB", "pairing 00:11:22:33:44:55". Lines are handled on the program's UI
+// thread once its message loop runs, and a chord's keys stay down for their hold time. Input(line) does the same at once
+// for tests (the keys come up by their time stamps).
 using System;
 using System.Threading;
 using System.Windows.Forms;
@@ -88,19 +90,36 @@ namespace VarioLib
             while ((line = Console.In.ReadLine()) != null)
             {
                 string l = line;
-                if (ui != null) ui.Post(delegate { Handle(l); }, null); else Handle(l);
+                Run(delegate { Handle(l); });
+                // The chord's keys stay down for its hold time, as on the device; the next line waits.
+                Action up = pendingUp;
+                pendingUp = null;
+                if (up == null) continue;
+                Thread.Sleep(pendingHold);
+                Run(delegate { up(); });
             }
         }
 
+        /// <summary>On the program's UI thread: waits until the program's message loop runs.</summary>
+        static void Run(SendOrPostCallback d)
+        {
+            if (ui != null) ui.Send(d, null); else d(null);
+        }
+
+        static Action pendingUp;
+        static int pendingHold;
+
         static void Handle(string line)
         {
-            if (!Input(line) && line.Trim().Length > 0) Host.Line("keys: not understood: " + line.Trim());
+            if (!Input(line, false) && line.Trim().Length > 0) Host.Line("keys: not understood: " + line.Trim());
         }
 
         /// <summary>Raises the events of one typed line (see the top of this file) on the calling thread: the keys
         /// go down at once and come up after the hold time (default 100 ms) by their time stamps. False if the line
         /// means nothing.</summary>
-        public static bool Input(string line)
+        public static bool Input(string line) { return Input(line, true); }
+
+        static bool Input(string line, bool now)
         {
             string[] w = line.Trim().Split(new[] { ' ', '\t' }, StringSplitOptions.RemoveEmptyEntries);
             if (w.Length == 0) return false;
@@ -120,10 +139,10 @@ namespace VarioLib
                 return true;
             }
             if (cmd == "pairing" && w.Length == 2) return Bluetooth.RequestPairing(w[1]);
-            return Chord(w, ts);
+            return Chord(w, ts, now);
         }
 
-        static bool Chord(string[] w, long ts)
+        static bool Chord(string[] w, long ts, bool now)
         {
             int hold = 100;
             if (w.Length > 2 || (w.Length == 2 && !int.TryParse(w[1], out hold))) return false;
@@ -171,12 +190,16 @@ namespace VarioLib
             if (joy != 0) OnJoystick?.Invoke(joy, ts);
             if (sys != 0) OnKey?.Invoke(sys, ts);
             if (pos != 0) OnSensor?.Invoke((short)pos, ts);
-            if (dots != 0) OnBrailleKeys?.Invoke(0, up);
-            if (disp != 0) OnDisplayKeys?.Invoke(0, up);
-            if (joy != 0) OnJoystick?.Invoke(0, up);
-            if (sys != 0) OnKey?.Invoke(0, up);
-            if (pos != 0) OnSensor?.Invoke(0, up);
-            OnInputChanged?.Invoke(0, up);
+            Action release = delegate
+            {
+                if (dots != 0) OnBrailleKeys?.Invoke(0, up);
+                if (disp != 0) OnDisplayKeys?.Invoke(0, up);
+                if (joy != 0) OnJoystick?.Invoke(0, up);
+                if (sys != 0) OnKey?.Invoke(0, up);
+                if (pos != 0) OnSensor?.Invoke(0, up);
+                OnInputChanged?.Invoke(0, up);
+            };
+            if (now) release(); else { pendingUp = release; pendingHold = hold; }
             return true;
         }
     }

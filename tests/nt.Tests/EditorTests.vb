@@ -296,4 +296,48 @@ Public Class EditorTests
         Dlg(Of nt.StandardDialogs.MsgBox)().BtOK.PerformClick()
         Assert.Equal("The house and the child.", Text)
     End Sub
+    <Fact>
+    Public Sub InsertDateAndTimeWriteTheClockAtTheCursor()
+        Dim f As String = Path.Combine(dir, "date.txt")
+        File.WriteAllText(f, "x")
+        Open(f)
+        ed.MI_InsertDate.PerformClick()
+        ed.MI_InsertTime.PerformClick()
+        Dim now As Date = nt.DateTime.GetLocalTime
+        Assert.Equal(nt.DateTime.Date2Str(now) & " " & nt.DateTime.Time2HMStr(now) & " x", Text)
+    End Sub
+
+    <Fact>
+    Public Sub ReadingContractedShowsGrade2OnTheBrailleMonitor()
+        Dim f As String = Path.Combine(dir, "read.txt")
+        File.WriteAllText(f, "The house and the child.")
+        Open(f)
+        ed.MI_Grade2Settings.PerformClick()
+        Dim g As nt.Grade2Settings = Dlg(Of nt.Grade2Settings)()
+        g.LB_Translator.SelectedItem = g.LB_Translator.Items.Cast(Of Object).First(Function(t) t.ToString = "UEB grade 2")
+        g.CB_ReadInGrade2.Checked = True
+        g.BT_OK.PerformClick()
+        TB.ShowText()
+        nt.EditorSettings.ReadContracted = False
+        Assert.Contains("h\se & ! *4", ed.Tb_BrailleMonitor.Text)   ' liblouis' grade 2 in the device's braille table
+    End Sub
+    <Fact>
+    Public Sub TypingContractedPutsThePrintWordInTheText()
+        Dim f As String = Path.Combine(dir, "typed.txt")
+        File.WriteAllText(f, "")
+        Open(f)
+        ed.MI_Grade2Settings.PerformClick()
+        Dim g As nt.Grade2Settings = Dlg(Of nt.Grade2Settings)()
+        g.LB_Translator.SelectedItem = g.LB_Translator.Items.Cast(Of Object).First(Function(t) t.ToString = "UEB grade 2")
+        g.CB_TypeInGrade2.Checked = True
+        g.BT_OK.PerformClick()
+        Type("⠓")
+        Dim w As nt.Grade2Input = Dlg(Of nt.Grade2Input)()   ' the word is typed on in the dialog
+        w.TB_Word.Text &= "⠳⠎⠑"
+        w.BT_OK.PerformClick()
+        Type(" ⠯")
+        Dlg(Of nt.Grade2Input)().BT_OK.PerformClick()
+        nt.EditorSettings.TypeContracted = False
+        Assert.Equal("house and", Text)
+    End Sub
 End Class

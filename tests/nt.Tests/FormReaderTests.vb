@@ -126,6 +126,18 @@ Public Class FormReaderTests
     End Sub
 
     <Fact>
+    Public Sub AStatusBoxIsAnsweredByDeviceKeys()
+        Dim answer As DialogResult = DialogResult.None
+        Dim interrupted As Boolean = False
+        nt.StandardDialogs.StatusBox.ShowInterruptable("working", "", Nothing, Nothing, Sub() interrupted = True, Function() interrupted, Sub(r) answer = r, 1, 0, 100)
+        Pump(400)                               ' the work has started
+        Assert.True(VarioLib.VarioUltraInputEx.Input("D4"))  ' its cancel button
+        Pump(600)
+        Assert.True(interrupted)
+        Assert.Equal(DialogResult.OK, answer)   ' the work reports done once interrupted
+    End Sub
+
+    <Fact>
     Public Sub AHintShowsAndGoes()
         Watch()
         Dim f As New Form

@@ -301,4 +301,125 @@ Public Class MenuTests
         again.readXML()
         Assert.Equal(120, again.BrlSimDelay)
     End Sub
+
+    ''' <summary>Runs a step with the braille line's texts gathered; messages left open are hidden after it.</summary>
+    Private Shared Function Lines(ByVal a As Action) As List(Of String)
+        Dim l As New List(Of String)
+        Dim h As nt.Braille.clsBrlOutDev.NewDataEventHandler = Sub(txt, c, ms, ml) l.Add(txt)
+        UI(Sub()
+               AddHandler nt.Braille.BrlDev_intern.NewData, h
+               Try
+                   a()
+               Finally
+                   RemoveHandler nt.Braille.BrlDev_intern.NewData, h
+                   For Each d As Windows.Forms.Form In Windows.Forms.Application.OpenForms.OfType(Of nt.StandardDialogs.MsgBox)().ToList()
+                       d.Hide()
+                   Next
+               End Try
+           End Sub)
+        Return l
+    End Function
+
+    Private Shared Function MenuMember(ByVal name As String) As Object
+        Return GetType(nt.ProntoMainMenu).GetProperty(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(nt.Globals.ProntoMenu, Nothing)
+    End Function
+
+    <Fact>
+    Public Sub AHelpItemOffersItsFileAndAboutShowsTheVersions()
+        Dim offered As String = Nothing
+        UI(Sub()
+               Dim help As Windows.Forms.MenuItem = nt.Globals.ProntoMenu.MenuHelp
+               Dim leaf As Windows.Forms.MenuItem = help.MenuItems.Cast(Of Windows.Forms.MenuItem)().First(Function(i) i.MenuItems.Count = 0)
+               IO.Directory.CreateDirectory(nt.Strings.Pathes.Help)
+               IO.File.WriteAllText(nt.Strings.Pathes.Help & "\menutest.txt", "help")
+               CType(MenuMember("FormReader"), nt.FormReader).Item(leaf).link = "menutest.txt"
+               Dim am As New nt.AppManager(New Windows.Forms.Form)
+               AddHandler am.On_FileOffered, Sub(f As String, m As ArrayList, ByRef c As Boolean)
+                                                 c = f.EndsWith("menutest.txt")
+                                                 If c Then offered = f
+                                             End Sub
+               leaf.PerformClick()
+               help.MenuItems(help.MenuItems.Count - 1).PerformClick()
+               Dim about As nt.Versions = Windows.Forms.Application.OpenForms.OfType(Of nt.Versions)().FirstOrDefault(Function(f) f.Visible)
+               Assert.NotNull(about)
+               about.Hide()
+           End Sub)
+        Assert.Equal(nt.Strings.Pathes.Help & "\menutest.txt", offered)
+    End Sub
+
+    ''' <summary>Types the chords on the device stand-in, quickly one after the other, and lets the program act.</summary>
+    Private Shared Sub Keys(ByVal ParamArray typed() As String)
+        For Each k As String In typed
+            Assert.True(VarioLib.VarioUltraInputEx.Input(k))
+            Pump(100)
+        Next
+        Pump(900)
+    End Sub
+
+    <Fact>
+    Public Sub GlobalKeysOfTheMenuAct()
+        Dim volume As Integer = nt.Audio.Mixer.MasterVolume, opened As Boolean = False, longTime As Boolean = nt.DateTime.Settings.S4_UseLongTimePattern
+        nt.DateTime.Settings.S4_UseLongTimePattern = False
+        Dim f As New Windows.Forms.Form With {.Menu = New Windows.Forms.MainMenu}
+        f.Menu.MenuItems.Add("menu").MenuItems.Add("item")
+        Dim l As List(Of String) = Lines(Sub()
+                                             Dim fr As New nt.FormReader(f, False)
+                                             f.Show()
+                                             Keys("S3")
+                                             opened = fr.MenuOpened
+                                             Keys("S4")
+                                             Keys("S4", "S4")
+                                             Keys("S3", "S3")
+                                             nt.Globals.ProntoMenu.Profiles()
+                                             If nt.Editor.settings Is Nothing Then nt.Editor.settings = New nt.EditorSettings ' as the program's editor has
+                                             Dim edSaved As Boolean = nt.clsXMLCfgFile.GetUserXmlFile("Editor.xml").GetConfigInfoStr("EditorSettings", "FilePath", Nothing) IsNot Nothing
+                                             nt.IOProfiles.IOProfileSettings.List(0) = New nt.IOProfiles.IOProfileSettings(1) With {.Name = "menutest"}
+                                             nt.IOProfiles.IOProfileSettings.Save()
+                                             nt.IOProfiles.IOProfileSettings.Load()
+                                             Keys("B1S1")
+                                             ' The profile saved the editor's settings; the editor tests start from what was there.
+                                             If Not edSaved Then nt.FormReader.RemoveUserDataSection("Editor.xml", "EditorSettings")
+                                             nt.IOProfiles.IOProfileSettings.List(0) = New nt.IOProfiles.IOProfileSettings(1, True)
+                                             nt.IOProfiles.IOProfileSettings.Save()
+                                             Keys("B7S4")
+                                             f.Close()
+                                         End Sub)
+        Dim now As Date = VarioLib.Clock.LocalTime
+        Try
+            Assert.True(opened)
+            Assert.Contains(l, Function(s) s.Contains(nt.DateTime.Time2HMStr(now)) OrElse s.Contains(nt.DateTime.Time2HMStr(now.AddMinutes(-1))))
+            Assert.Contains(l, Function(s) s.Contains(nt.DateTime.Date2Str(now)))
+            Assert.Contains(l, Function(s) s.Contains(nt.Power.Charge().ToString & "% accu"))
+            Assert.Contains(l, Function(s) s.Contains("Profile menutest has been loaded"))
+            Assert.Equal(10, nt.Audio.Mixer.MasterVolume)
+        Finally
+            nt.DateTime.Settings.S4_UseLongTimePattern = longTime
+            UI(Sub()
+                   nt.Audio.Mixer.MasterVolume = volume
+                   nt.Audio.SaveSettings()
+               End Sub)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub BatteryWarningAndAWriteProtectedCardReachTheUser()
+        Dim st As VarioLib.Battery.State = VarioLib.Battery.CurrentState
+        Dim l As List(Of String) = Lines(Sub()
+                                             Try
+                                                 st.ACConnected = False
+                                                 st.EnergyAvailablePercent = 20
+                                                 Pump(2200)
+                                                 st.EnergyAvailablePercent = 4
+                                                 Pump(2200)
+                                             Finally
+                                                 st.ACConnected = True
+                                                 st.EnergyAvailablePercent = 100
+                                             End Try
+                                             ' /proc takes no new file, as a write-protected card.
+                                             nt.Globals.version_Image = VarioLib.DeviceInfo.OSVersion
+                                             GetType(nt.AppManager).GetMethod("RaiseMediaChanged", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(MenuMember("AppManager"), New Object() {"/proc", True})
+                                         End Sub)
+        Assert.Contains(l, Function(s) s.Contains(nt.Power.Power_Strings.accu_warn_X_percent_brl.Replace("_X_", "4")))
+        Assert.Contains(l, Function(s) s.Contains(nt.Strings.General.Msg_StorageMediaIsWriteprotected))
+    End Sub
 End Class

@@ -9,9 +9,11 @@ Public Class ValdeRoTests
     Private Shared ReadOnly Alarms As valdeRo.Alarms, FM As valdeRo.FileManager
 
     Shared Sub New()
-        For Each t As String In {"Config:init", "clsXMLCfgFile:init_defaults", "Braille:init", "Strings:init", "DateTime:init", "Globals:init", "BrailleCoding.BrailleServices:init", "Audio:init", "FormReader:Init", "Keyboard:init"}
+        For Each t As String In {"Config:init", "clsXMLCfgFile:init_defaults", "Braille:init", "Strings:init", "DateTime:init", "Globals:init", "BrailleCoding.BrailleServices:init", "Audio:init", "FormReader:Init", "Keyboard:init", "Power:init"}
             Member(GetType(nt.FormReader).Assembly.GetType("nt." & t.Split(":"c)(0)), t.Split(":"c)(1))   ' as Loader.LoadPronto does
         Next
+        GetType(nt.FormReader).Assembly.GetType("nt.Globals").GetField("ProntoMenu", Flags).SetValue(Nothing, Activator.CreateInstance(GetType(nt.FormReader).Assembly.GetType("nt.ProntoMainMenu"), True))
+        GetType(nt.Editor).GetField("MyInstance", Flags).SetValue(Nothing, Activator.CreateInstance(GetType(nt.Editor), True))   ' the editor needs the main menu first
         Dim dev As Object = Member(GetType(nt.Braille), "BrlDev_intern"), ev As EventInfo = dev.GetType.GetEvent("NewData", Flags)
         ev.AddEventHandler(dev, [Delegate].CreateDelegate(ev.EventHandlerType, GetType(ValdeRoTests).GetMethod("BrailleOut", Flags)))
         Directory.CreateDirectory(nt.Strings.Pathes.Beep)
@@ -171,13 +173,9 @@ Public Class ValdeRoTests
         Browse(root, "sub")
         Member(FM, "DoOpen")
         Assert.Equal({"a.txt"}, Names())
-        Dim app As New nt.AppManager(New Form), opened As String = ""   ' an app that takes .txt, as the editor does
-        AddHandler app.On_FileOffered, Sub(f As String, m As ArrayList, ByRef c As Boolean)
-                                           c = f.EndsWith(".txt") : opened = f
-                                       End Sub
         FL.SelectItem("a.txt")
-        Member(FM, "DoOpen")
-        Assert.EndsWith("a.txt", opened)
+        Member(FM, "DoOpen")     ' offered to the apps: the editor opens it
+        Assert.Equal((root & "\sub\a.txt").Replace("\", "/"), Ctl(Member(GetType(nt.Editor), "MyInstance"), "TB_Editor").Text)
         FL.step_out()
         Assert.Equal("sub", FL.SelectedItem.name)
         Member(FM, "DoNewFolder")
