@@ -107,7 +107,6 @@ Public Class BrailleTests
                EndMessage()
                nt.BrailleDisplayMode.settings.DeviceEmulationMode = If(VarioLib.BrailleDisplayMode.EmulationMode = VarioLib.BrailleDisplayMode.DeviceEmulationMode.BrailleDis_340, 2, 1)
                nt.BrailleDisplayMode.SetDeviceEmulationMode()
-               Pump(600)
                Assert.True(nt.Braille.Busy.running)
                Assert.Contains(New Integer() {27, 228}, Function(p) p = Cells(0))
                Assert.Contains("setting", LineText())

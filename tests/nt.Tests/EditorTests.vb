@@ -19,11 +19,12 @@ Public Class EditorTests
         If Directory.Exists(dir) Then Directory.Delete(dir, True)
         Directory.CreateDirectory(dir)
         nt.EditorSettings.Translator = "UEB grade 2"
-        nt.EditorSettings.FilePath_SuspendBackup = Path.Combine(dir, "backup") & "/"
         ed = New nt.Editor
         nt.Editor.MyInstance = ed
         ' The editor's first load (shown from the main menu in the program): translators and the default document.
         GetType(nt.Editor).GetMethod("initialize", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(ed, Nothing)
+        ' After the editor has read its saved settings, which other tests of the run may have written.
+        nt.EditorSettings.FilePath_SuspendBackup = Path.Combine(dir, "backup") & "/"
     End Sub
 
     Private Shared Function TB() As nt.clsRichEdit_SR
