@@ -7,7 +7,7 @@ Public Class BrailleCodingTests
     Shared Sub New()
         ' The program's start order (Loader.LoadPronto).
         nt.Config.init()
-        nt.Braille.init()
+        If nt.Braille.BrlDev_intern Is Nothing Then nt.Braille.init() ' one braille line for the whole run, as in the program
         nt.Strings.init()
         BrailleServices.init()
     End Sub

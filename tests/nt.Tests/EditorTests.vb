@@ -11,7 +11,7 @@ Public Class EditorTests
 
     Shared Sub New()
         nt.Config.init()
-        nt.Braille.init()
+        If nt.Braille.BrlDev_intern Is Nothing Then nt.Braille.init() ' one braille line for the whole run, as in the program
         nt.BrailleCoding.BrailleServices.init()
         nt.Keyboard.settings = New nt.Keyboard.KeyboardSettings
         nt.Keyboard.Commands = New nt.Keyboard.clsCommands
