@@ -307,6 +307,12 @@ Public Class MenuTests
         Dim l As New List(Of String)
         Dim h As nt.Braille.clsBrlOutDev.NewDataEventHandler = Sub(txt, c, ms, ml) l.Add(txt)
         UI(Sub()
+               ' What an earlier test left on the line is ended first, as a key ends it.
+               For Each d As Windows.Forms.Form In Windows.Forms.Application.OpenForms.OfType(Of nt.StandardDialogs.MsgBox)().ToList()
+                   d.Hide()
+               Next
+               Dim consumed As Boolean
+               nt.FormReader.UnobtrusiveMessage.ProntoKeyInfo(New nt.Keyboard.clsDeviceKeys, consumed)
                AddHandler nt.Braille.BrlDev_intern.NewData, h
                Try
                    a()
