@@ -2,15 +2,19 @@ Partial Public Class FormReader
 
     ''' <summary>Makes LB a file list: it shows the folder actualpath and steps through folders, zip files and FTP accounts.</summary>
     Public Function InitFileListBox(ByVal LB As System.Windows.Forms.ListBox) As clsFileListBox
-        Return New clsFileListBox(LB)
+        Dim flb As New clsFileListBox(Me, LB)
+        AddControl(flb)
+        Return flb
     End Function
 
     ''' <summary>
     ''' The file list a form drives. Local folders are read from disk; a .zip file is entered like a
-    ''' folder (zip items); FTP accounts show as virtual folders in the root. Enter opens (File_Activated)
-    ''' or steps in, Backspace steps out.
+    ''' folder (zip items); FTP accounts show as virtual folders in the root. As the form's reader it
+    ''' takes the Tree_ commands: Tree_ActivateItem opens (File_Activated) or steps in, Tree_MoveToParent
+    ''' steps out; the braille line shows the item by the FileListBox templates.
     ''' </summary>
     Public Class clsFileListBox
+        Inherits clsControl
 
         Public Enum enItemGroup
             marked
@@ -32,7 +36,8 @@ Partial Public Class FormReader
         Private Account As Tools.FTP.clsAccount = Nothing, VirtualPath As String = ""
         Private BookmarkPath As String = "", BookmarkName As String = ""
 
-        Public Sub New(ByVal LB As System.Windows.Forms.ListBox)
+        Public Sub New(ByVal fr As FormReader, ByVal LB As System.Windows.Forms.ListBox)
+            MyBase.New(fr, LB)
             Me.LB = LB
         End Sub
 
@@ -318,17 +323,6 @@ Partial Public Class FormReader
             SelectItem(left)
         End Sub
 
-        ''' <summary>Enter opens a local file (File_Activated) or steps in; Backspace steps out.</summary>
-        Private Sub LB_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles LB.KeyDown
-            If e.KeyCode = System.Windows.Forms.Keys.Enter Then
-                Activate()
-                e.Handled = True
-            ElseIf e.KeyCode = System.Windows.Forms.Keys.Back Then
-                step_out()
-                e.Handled = True
-            End If
-        End Sub
-
         Private Sub LB_DoubleClick(ByVal sender As Object, ByVal e As EventArgs) Handles LB.DoubleClick
             Activate()
         End Sub
@@ -340,6 +334,83 @@ Partial Public Class FormReader
             If fp.fi IsNot Nothing Then RaiseEvent File_Activated(fp, consumed)
             If Not consumed Then step_in()
         End Sub
+#End Region
+
+#Region " reader "
+        Friend Overrides Function Settings() As ControlsSettings.Presentation
+            If SelectedItem IsNot Nothing AndAlso SelectedItem.isFolder Then Return ControlsSettings.FLB_Folder_Settings
+            Return ControlsSettings.FLB_File_Settings
+        End Function
+
+        Friend Overrides Function Content(ByRef cursor As Integer) As String
+            cursor = -1
+            If SelectedItem Is Nothing Then Return Strings.FilelistboxControl.Brl_NoFile
+            Return SelectedItem.ToString
+        End Function
+
+        ''' <summary>Size (files only), date, the folder shown and the element type (local, zip, ftp, dropbox).</summary>
+        Friend Overrides Function Details() As String()
+            Dim fp As clsFileProps = SelectedItem
+            If fp Is Nothing Then Return MyBase.Details()
+            Dim size As String = ""
+            If Not fp.isFolder Then
+                Dim units As String() = {Strings.FilelistboxControl.Brl_byte, Strings.FilelistboxControl.Brl_Kilobyte, Strings.FilelistboxControl.Brl_Megabyte, Strings.FilelistboxControl.Brl_Gigabyte}
+                Dim u As Integer = 0, v As Double = fp.Size
+                While v >= 1024 AndAlso u < 3
+                    v /= 1024 : u += 1
+                End While
+                size = Math.Round(v, If(u = 0, 0, 1)).ToString(Config.CultureInfo) & units(u)
+            End If
+            Dim types As String() = Strings.FilelistboxControl.BrlElementType_LocalZipFtpDropbox.Split(","c)
+            Dim type As Integer = If(fp.isZipItem, 1, If(fp.isVirtualItem, If(fp.vi.account.Dropbox, 3, 2), 0))
+            Return New String() {size, If(fp.Date = Nothing, "", DateTime.Date2Str(fp.Date)), If(Account Is Nothing, actualpath, FTP_GetVirtualPath), If(type < types.Length, types(type), "")}
+        End Function
+
+        Friend Overrides Sub DeviceKey(ByVal ie As Keyboard.clsDeviceKeys, ByRef consumed As Boolean)
+            consumed = TreeCommand(AddressOf ie.IsCommand)
+        End Sub
+
+        Friend Overrides Sub PS2Key(ByVal e As Keyboard.clsPS2Keys)
+            If e.IsMakeCode Then e.Handled = TreeCommand(AddressOf e.IsCommand)
+        End Sub
+
+        ''' <summary>Runs the Tree_ command of Keyboard.Commands that IsCommand matches; False for other keys.</summary>
+        Private Function TreeCommand(ByVal IsCommand As Func(Of String, Boolean)) As Boolean
+            Dim n As Integer = LB.Items.Count, i As Integer = LB.SelectedIndex
+            With Keyboard.Commands
+                If IsCommand(.Tree_Prev) Then
+                    If i > 0 Then LB.SelectedIndex = i - 1
+                ElseIf IsCommand(.Tree_Next) Then
+                    If i < n - 1 Then LB.SelectedIndex = i + 1
+                ElseIf IsCommand(.Tree_First) Then
+                    If n > 0 Then LB.SelectedIndex = 0
+                ElseIf IsCommand(.Tree_Last) Then
+                    LB.SelectedIndex = n - 1
+                ElseIf IsCommand(.Tree_MoveToParent) Then
+                    step_out()
+                ElseIf IsCommand(.Tree_OpenChild) Then
+                    step_in()
+                ElseIf IsCommand(.Tree_ActivateItem) Then
+                    Activate()
+                ElseIf IsCommand(.Tree_ToggleMarkingOfItem) Then
+                    toggle_marking(enItemGroup.marked)
+                ElseIf IsCommand(.Tree_ClearMarkings) Then
+                    set_marking(enItemGroup.all, False)
+                ElseIf IsCommand(.Tree_MarkPrev) OrElse IsCommand(.Tree_MarkNext) OrElse IsCommand(.Tree_MarkToFirst) OrElse IsCommand(.Tree_MarkToLast) Then
+                    If i < 0 Then Return True
+                    Dim j As Integer = If(IsCommand(.Tree_MarkPrev), Math.Max(i - 1, 0), If(IsCommand(.Tree_MarkNext), Math.Min(i + 1, n - 1), If(IsCommand(.Tree_MarkToFirst), 0, n - 1)))
+                    For k As Integer = Math.Min(i, j) To Math.Max(i, j)
+                        CType(LB.Items(k), clsFileProps).isMarked = True
+                    Next
+                    Redraw()
+                    LB.SelectedIndex = j
+                Else
+                    Return False
+                End If
+            End With
+            If FR.Active Then FR.ShowActiveControl(enPresentationType.ContentChanged, True, False, False)
+            Return True
+        End Function
 #End Region
 
 #Region " marking and bookmarks "

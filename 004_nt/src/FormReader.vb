@@ -138,7 +138,7 @@ Partial Public Class FormReader
                 index = (CType(C, ListBox).SelectedIndex + 1).ToString
                 count = CType(C, ListBox).Items.Count.ToString
             End If
-            Dim pre As String = FillTemplate(Settings(), label, acc, Status(), "", "", index, count, "_CONTENT_")
+            Dim pre As String = FillTemplate(Settings(), label, acc, Status(), "", "", index, count, "_CONTENT_", False, Details())
             ' The text box templates hold no content; the text follows them.
             If TypeOf C Is TextBoxBase AndAlso Not pre.Contains("_CONTENT_") Then pre = (pre & " _CONTENT_").TrimStart()
             Dim cpos As Integer = pre.IndexOf("_CONTENT_")
@@ -150,6 +150,11 @@ Partial Public Class FormReader
                 FR.Show(s, If(cursor < 0, -1, title.Length + cpos + cursor), title.Length + cpos)
             End If
         End Sub
+
+        ''' <summary>Size, date, path and element type of the item shown, for the file list's templates.</summary>
+        Friend Overridable Function Details() As String()
+            Return New String() {"", "", "", ""}
+        End Function
 
         ''' <summary>Control keys: list moves, check box toggle, button press, text input.</summary>
         Friend Overridable Sub DeviceKey(ByVal ie As Keyboard.clsDeviceKeys, ByRef consumed As Boolean)
@@ -552,16 +557,17 @@ Partial Public Class FormReader
     End Sub
 
     ''' <summary>
-    ''' Fills a ControlsSettings template: the placeholders _LABEL_ etc. are replaced, and content
-    ''' is put where _CONTENT_ stands. Items that stay empty leave no double blanks.
+    ''' Fills a ControlsSettings template: the placeholders _LABEL_ etc. are replaced (details: _SIZE_,
+    ''' _DATE_, _PATH_, _ELEMENTTYPE_), and content is put where _CONTENT_ stands. Items that stay empty leave no double blanks.
     ''' </summary>
-    Friend Shared Function FillTemplate(ByVal p As ControlsSettings.Presentation, ByVal label As String, ByVal acc As String, ByVal status As String, ByVal shortcut As String, ByVal menuname As String, ByVal index As String, ByVal count As String, ByVal content As String, Optional ByVal brief As Boolean = False) As String
+    Friend Shared Function FillTemplate(ByVal p As ControlsSettings.Presentation, ByVal label As String, ByVal acc As String, ByVal status As String, ByVal shortcut As String, ByVal menuname As String, ByVal index As String, ByVal count As String, ByVal content As String, Optional ByVal brief As Boolean = False, Optional ByVal details As String() = Nothing) As String
+        If details Is Nothing Then details = New String() {"", "", "", ""}
         ControlsSettings.init()
         Dim t As String
         If brief AndAlso p.current.Braille_Short <> "" Then t = p.current.Braille_Short_Template Else t = p.current.Braille_Template
         t = t.Replace("_LABEL_", label).Replace("_ACCELERATOR_", acc).Replace("_STATUS_", status).Replace("_SHORTCUT_", shortcut)
         t = t.Replace("_MENUNAME_", menuname).Replace("_ELEMENTINDEX_", index).Replace("_ELEMENTCOUNT_", count).Replace("_CODEINDICATOR_", "")
-        t = t.Replace("_SIZE_", "").Replace("_DATE_", "").Replace("_PATH_", "").Replace("_ELEMENTTYPE_", "")
+        t = t.Replace("_SIZE_", details(0)).Replace("_DATE_", details(1)).Replace("_PATH_", details(2)).Replace("_ELEMENTTYPE_", details(3))
         t = t.Replace("_CONTENT_", content)
         While t.Contains("  ")
             t = t.Replace("  ", " ")

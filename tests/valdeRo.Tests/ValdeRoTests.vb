@@ -197,6 +197,37 @@ Public Class ValdeRoTests
         Assert.False(Directory.Exists(root & "\sub"))
     End Sub
 
+    ''' <summary>Chords on the device's keys, as the stand-in takes them from standard input.</summary>
+    Private Shared Sub Press(ParamArray chords() As String)
+        For Each c As String In chords
+            Assert.True(VarioLib.VarioUltraInputEx.Input(c))
+            Dim t As Date = Date.Now.AddMilliseconds(300)
+            Do While Date.Now < t
+                Application.DoEvents() : Threading.Thread.Sleep(10)
+            Loop
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub TheFileListIsWalkedAndMarkedByKeys()
+        Dim root As String = NewFolder()
+        Directory.CreateDirectory(root & "\a")
+        File.WriteAllText(root & "\a\x.txt", "x") : File.WriteAllText(root & "\b.txt", "bb") : File.WriteAllText(root & "\c.txt", "")
+        FM.Hide()
+        nt.Applications.FileManager.Show(root)
+        Press("W3")                                       ' Tree_Next
+        Assert.StartsWith("LI b.txt 2B ", Line)
+        Dim shiftDown As New KeyEventArgs(Keys.Down Or Keys.Shift)   ' Tree_MarkNext, a PC key
+        GetType(Control).GetMethod("OnKeyDown", Flags).Invoke(FM, {shiftDown})
+        Assert.Equal("c.txt", FL.SelectedItem.name)
+        Assert.Equal({"*b.txt", "*c.txt"}, CType(Ctl(FM, "FileList"), ListBox).Items.Cast(Of Object).Skip(1).Select(Function(i) i.ToString).ToArray)
+        Press("W1", "W1", "W5")                           ' Tree_ActivateItem steps into a folder
+        Assert.Equal({"x.txt"}, Names())
+        Press("W2")                                       ' Tree_MoveToParent
+        Assert.Equal("a", FL.SelectedItem.name)
+        FM.Hide()
+    End Sub
+
     <Fact>
     Public Sub MarkedFilesAreCopiedWithCopyOfNamesAndMetadata()
         Dim src As String = NewFolder(), dst As String = NewFolder()
