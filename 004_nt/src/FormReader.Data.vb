@@ -10,11 +10,11 @@ Partial Public Class FormReader
         Return section
     End Function
 
-    ''' <summary>Public fields, instance and Shared, that can be written.</summary>
-    Private Shared Function DataFields(ByVal obj As Object) As List(Of FieldInfo)
+    ''' <summary>Public fields, instance and Shared, that can be written; for writing out also ReadOnly instance fields.</summary>
+    Private Shared Function DataFields(ByVal obj As Object, Optional ByVal writing As Boolean = False) As List(Of FieldInfo)
         Dim l As New List(Of FieldInfo)
         For Each fi As FieldInfo In obj.GetType().GetFields(BindingFlags.Public Or BindingFlags.Instance Or BindingFlags.Static Or BindingFlags.FlattenHierarchy)
-            If fi.IsInitOnly OrElse fi.IsLiteral Then Continue For
+            If (fi.IsInitOnly AndAlso (fi.IsStatic OrElse Not writing)) OrElse fi.IsLiteral Then Continue For
             Dim t As Type = fi.FieldType
             If t Is GetType(String) OrElse t.IsPrimitive OrElse t.IsEnum OrElse t Is GetType(Decimal) Then l.Add(fi)
         Next
@@ -124,11 +124,14 @@ Partial Public Class FormReader
         Next
     End Sub
 
-    ''' <summary>Writes the public fields of obj (Shared or not) to a section of a user XML file.</summary>
+    ''' <summary>
+    ''' Writes the public fields of obj (Shared or not) to a section of a user XML file. ReadOnly
+    ''' fields are written too but never read back (FileMetaData reads its Fullname through a writable twin).
+    ''' </summary>
     Public Shared Sub WriteUserData(ByVal obj As Object, ByVal xmlFile As String, ByVal section As String)
         Dim cfg As clsXMLCfgFile = clsXMLCfgFile.GetUserXmlFile(xmlFile)
         section = SectionOf(obj, section)
-        For Each fi As FieldInfo In DataFields(obj)
+        For Each fi As FieldInfo In DataFields(obj, True)
             Dim v As Object = fi.GetValue(obj)
             If v Is Nothing Then Continue For
             If TypeOf v Is Boolean Then

@@ -222,11 +222,16 @@ Public Class EditorTests
     Public Sub CursorAndBookmarkAreKeptPerFile()
         Dim f As String = Path.Combine(dir, "meta.txt")
         File.WriteAllText(f, "abcdef")
+        nt.Tools.FileMetaData.DeleteFile(f)         ' what an earlier run kept for it
         Open(f)
         Key(Keys.Right) : Key(Keys.Right)
         ed.MI_SetBookmark.PerformClick()
         Key(Keys.Right)
         ed.MI_FileClose.PerformClick()
+        Pump(200)                                   ' FileMetaData.xml is written on a timer
+        Dim store As Type = GetType(nt.Tools.FileMetaData)   ' a restart: the store reads the file again
+        CType(store.GetField("Data", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing), IList).Clear()
+        store.GetFields(BindingFlags.NonPublic Or BindingFlags.Static).First(Function(x) x.FieldType Is GetType(Boolean) AndAlso x.Name.Contains("isInitialized")).SetValue(Nothing, False)
         Open(f)
         Assert.Equal(3, TB.cursor)
         Key(Keys.Home)

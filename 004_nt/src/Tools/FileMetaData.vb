@@ -193,7 +193,7 @@ Public Class FileMetaData
             Dim EourDataIntern As New clsObjDataIntern
             FormReader.ReadUserData(EourDataIntern, metafile, sectionName(i))
             If (EourDataIntern.Fullname = "") Then Exit While
-            Dim EourData As clsObjData = EourDataIntern.clone
+            Dim EourData As clsObjData = EourDataIntern.clone(EourDataIntern.Fullname)
             Data.Add(EourData)
             EourDataIntern = Nothing
             i += 1
