@@ -151,9 +151,9 @@ Partial Public Class FormReader
             End If
         End Sub
 
-        ''' <summary>Size, date, path and element type of the item shown, for the file list's templates.</summary>
+        ''' <summary>Size, date, path and element type of the item shown, for the file list's templates; Nothing: none.</summary>
         Friend Overridable Function Details() As String()
-            Return New String() {"", "", "", ""}
+            Return Nothing
         End Function
 
         ''' <summary>Control keys: list moves, check box toggle, button press, text input.</summary>
