@@ -717,9 +717,10 @@ Friend Class clsRichEdit_SR
             Try
                 If Config.UI_Style = Config.enUI_Style.conversational Then StandardDialogs.MsgBox.ShowHint(Editor.str.OpeningWaitMsg, StandardDialogs.MsgBox.enHintType.dispensable)
                 ' doc2txt takes its paths inside an XML-like command line, so special characters
-                ' are written as entities.
+                ' are written as entities. The quotes keep it one argument with its backslashes
+                ' and spaces (Mono splits an unquoted command line as a shell does).
                 Dim from As String = replaceXMLentities(fname)
-                Dim p As Process = Process.Start(Strings.Pathes.Local & "\doc2txt.exe", "<doc2txt><open>" & from & "</open><save>" & filename & "</save></doc2txt>")
+                Dim p As Process = Process.Start(Strings.Pathes.Local & "\doc2txt.exe", Chr(34) & "<doc2txt><open>" & from & "</open><save>" & filename & "</save></doc2txt>" & Chr(34))
                 ' Polls every 100 ms until the converter has exited.
                 While Not p.HasExited
                     System.Threading.Thread.Sleep(100)

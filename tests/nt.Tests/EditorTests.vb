@@ -127,6 +127,16 @@ Public Class EditorTests
     End Sub
 
     <Fact>
+    Public Sub WordFileOpensWithItsParagraphsAsLines()
+        Dim f As String = Path.Combine(dir, "it's a.docx")
+        Using z As New Compression.ZipArchive(File.Create(f), Compression.ZipArchiveMode.Create), w As New StreamWriter(z.CreateEntry("word/document.xml").Open())
+            w.Write("<w:document xmlns:w=""http://schemas.openxmlformats.org/wordprocessingml/2006/main""><w:body><w:p><w:r><w:t>One</w:t></w:r></w:p><w:p><w:r><w:t>Two</w:t></w:r></w:p></w:body></w:document>")
+        End Using
+        Open(f)
+        Assert.Equal("One" & vbCr & "Two" & vbCr, Text)
+    End Sub
+
+    <Fact>
     Public Sub SaveAsOntoAnExistingFileAsksBeforeOverwriting()
         Dim f As String = Path.Combine(dir, "exists.txt")
         File.WriteAllText(f, "old")
