@@ -317,9 +317,10 @@ Public Class FileManager
     End Sub
 
     ''' <summary>
-    ''' This runs directly after each pasted item and also from FormReader_ON_EndOfKeyProcessing.
-    ''' The second caller resumes a paste once a dialog callback has set PendingCommand back to
-    ''' paste. The busy beep stops only when no command is left pending.
+    ''' This runs directly after each pasted item and each overwrite answer, and also from
+    ''' FormReader_ON_EndOfKeyProcessing. The last caller resumes a paste once another dialog
+    ''' callback (the zip password) has set PendingCommand back to paste. The busy beep stops only
+    ''' when no command is left pending.
     ''' </summary>
     Private Sub CheckForPendingCommands()
         If PendingCommand = enPendingCommand.paste Then
@@ -1084,9 +1085,10 @@ Public Class FileManager
                 'file already exists, ask user !
                 lastFullname = fullname
                 lastFp = fp
-                ' The beep stops while the question is shown; frmAskOverwrite_done restarts it
-                ' unless the answer is Cancel.
+                ' The beep stops and the paste waits (PendingCommand none) while the question is
+                ' shown; frmAskOverwrite_done restarts the beep unless the answer is Cancel.
                 Audio.BusyBeep_Stop(False)
+                PendingCommand = enPendingCommand.none
                 MsgBox.Show(str.MsgBoxAskOverwriteFile.Replace("_FILENAME_", fullname), MsgBox.enButtons.YesNoCancel, MsgBox.enDefaultBt.BtYes, AddressOf frmAskOverwrite_done)
             ElseIf overwrite_all_files = True And overwrite_protected_files = True Then
                 Try
@@ -1103,6 +1105,7 @@ Public Class FileManager
                 lastFullname = fullname
                 lastFp = fp
                 Audio.BusyBeep_Stop(False)
+                PendingCommand = enPendingCommand.none
                 MsgBox.Show(str.MsgBoxAskOverwriteProtectedFile.Replace("_FILENAME_", fullname), MsgBox.enButtons.YesNoCancel, MsgBox.enDefaultBt.BtYes, AddressOf frmAskOverwrite_done)
             End If
 
@@ -1268,6 +1271,7 @@ Public Class FileManager
                 lastFullname = fullname
                 lastFp = fp
                 Audio.BusyBeep_Stop(False)
+                PendingCommand = enPendingCommand.none
                 MsgBox.Show(str.MsgBoxAskOverwriteFolder.Replace("_FOLDERNAME_", fullname), MsgBox.enButtons.YesNoCancel, MsgBox.enDefaultBt.BtYes, AddressOf frmAskOverwrite_done)
             End If
 
@@ -1420,14 +1424,15 @@ Public Class FileManager
 
     ''' <summary>
     ''' Yes overwrites this item, and OK overwrites it plus all further items of the same kind. No
-    ''' skips it. Cancel empties CutCopyList, so the next CheckForPendingCommands ends the paste
-    ''' with the count so far. The paste itself resumes from end-of-key processing.
+    ''' skips it. Cancel empties CutCopyList, so the CheckForPendingCommands at the end ends the
+    ''' paste with the count so far; otherwise it goes on with the next item.
     ''' </summary>
     Private Sub frmAskOverwrite_done(ByVal result As System.Windows.Forms.DialogResult)
         Dim ovr As Boolean = False
         Dim cont As Boolean = True
 
         BringToFront()
+        PendingCommand = enPendingCommand.paste
         Select Case result
             Case Windows.Forms.DialogResult.Yes
                 ovr = True
@@ -1465,6 +1470,7 @@ Public Class FileManager
                 End Try
             End If
         End If
+        CheckForPendingCommands()
     End Sub
 
     ''' <summary>

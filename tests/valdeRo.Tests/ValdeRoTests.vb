@@ -383,6 +383,29 @@ Public Class ValdeRoTests
         FM.Hide()
     End Sub
 
+    ' ---------------------------------------------------------------- file manager (issue 22)
+
+    <Fact>
+    Public Sub APasteAsksOnceForEachExistingItemAndStaysInItsFolder()
+        Dim src As String = NewFolder(), dst As String = NewFolder()
+        Directory.CreateDirectory(src & "\inner") : Directory.CreateDirectory(dst & "\inner")
+        File.WriteAllText(src & "\inner\i.txt", "i") : File.WriteAllText(src & "\a.txt", "new") : File.WriteAllText(src & "\b.txt", "b") : File.WriteAllText(dst & "\a.txt", "old")
+        Browse(src, "a.txt")
+        Member(FM, "DoMarkAll") : Member(FM, "DoCopy")
+        FM.Hide()
+        nt.Applications.FileManager.Show(dst)
+        Press("B912368")                                  ' Edit > paste (v+B9B8)
+        For Each name As String In {"inner", "a.txt"}
+            Assert.Contains(name, Message)
+            Answer(DialogResult.Yes)
+        Next
+        Assert.Equal("", Message)
+        Assert.Equal("i", File.ReadAllText(dst & "\inner\i.txt"))
+        Assert.Equal("new", File.ReadAllText(dst & "\a.txt"))
+        Assert.Equal({"inner", "a.txt", "b.txt"}, Names())
+        FM.Hide()
+    End Sub
+
 End Class
 
 ''' <summary>
