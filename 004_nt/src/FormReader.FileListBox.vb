@@ -470,9 +470,10 @@ Partial Public Class FormReader
             Dim p As String = BookmarkPath, n As String = BookmarkName
             SetBookmark()
             If p = "" Then Exit Sub
+            Dim here As String() = {BookmarkPath, BookmarkName}
             BookmarkPath = p : BookmarkName = n
             JumpBookmark()
-            BookmarkPath = actualpath : BookmarkName = n
+            BookmarkPath = here(0) : BookmarkName = here(1)
         End Sub
 #End Region
 

@@ -406,6 +406,20 @@ Public Class ValdeRoTests
         FM.Hide()
     End Sub
 
+    <Fact>
+    Public Sub ToggleBookmarkGoesToTheBookmarkAndBack()
+        Dim root As String = NewFolder()
+        Directory.CreateDirectory(root & "\deep\er")
+        File.WriteAllText(root & "\deep\er\needle7.txt", "") : File.WriteAllText(root & "\a.doc", "")
+        Browse(root & "\deep\er", "needle7.txt")
+        Member(FM, "MI_SetBookmark_Click", Nothing, EventArgs.Empty)
+        Browse(root, "a.doc")
+        For Each name As String In {"needle7.txt", "a.doc", "needle7.txt"}
+            Member(FM, "MI_ToggleBookmark_Click", Nothing, EventArgs.Empty)
+            Assert.Equal(name, FL.SelectedItem.name)
+        Next
+    End Sub
+
 End Class
 
 ''' <summary>
