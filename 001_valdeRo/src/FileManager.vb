@@ -123,6 +123,14 @@ Public Class FileManager
         Zip.Flush_CachedItems()
     End Sub
 
+    ''' <summary>
+    ''' Where the system does not give the list the focus back when a dialog closes (Mono without a
+    ''' window manager), it takes it here, so its refresh runs and the menu follows the selected item.
+    ''' </summary>
+    Private Sub FileManager_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Activated
+        If FileList.Focus() Then UpdateMenuVisibility()
+    End Sub
+
 #Region "API"
     ''' <summary>
     ''' Exit is enabled only while the form was opened through API_Show.

@@ -420,6 +420,21 @@ Public Class ValdeRoTests
         Next
     End Sub
 
+    <Fact>
+    Public Sub AfterADialogTheListHasTheFocusAndTheMenuFollowsIt()
+        Dim root As String = NewFolder()
+        Directory.CreateDirectory(root & "\docs")
+        File.WriteAllText(root & "\docs.zip", "")
+        FM.Hide()
+        nt.Applications.FileManager.Show(root)
+        Press("B91458")                                   ' File > delete (d+B9B8), on docs
+        Answer(DialogResult.Yes)
+        Application.DoEvents()
+        Assert.True(Ctl(FM, "FileList").Focused)
+        Assert.True(CType(Member(FM, "MI_Unzip"), MenuItem).Enabled)
+        FM.Hide()
+    End Sub
+
 End Class
 
 ''' <summary>
