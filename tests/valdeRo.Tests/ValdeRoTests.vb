@@ -383,6 +383,58 @@ Public Class ValdeRoTests
         FM.Hide()
     End Sub
 
+    ' ---------------------------------------------------------------- file manager (issue 22)
+
+    <Fact>
+    Public Sub APasteAsksOnceForEachExistingItemAndStaysInItsFolder()
+        Dim src As String = NewFolder(), dst As String = NewFolder()
+        Directory.CreateDirectory(src & "\inner") : Directory.CreateDirectory(dst & "\inner")
+        File.WriteAllText(src & "\inner\i.txt", "i") : File.WriteAllText(src & "\a.txt", "new") : File.WriteAllText(src & "\b.txt", "b") : File.WriteAllText(dst & "\a.txt", "old")
+        Browse(src, "a.txt")
+        Member(FM, "DoMarkAll") : Member(FM, "DoCopy")
+        FM.Hide()
+        nt.Applications.FileManager.Show(dst)
+        Press("B912368")                                  ' Edit > paste (v+B9B8)
+        For Each name As String In {"inner", "a.txt"}
+            Assert.Contains(name, Message)
+            Answer(DialogResult.Yes)
+        Next
+        Assert.Equal("", Message)
+        Assert.Equal("i", File.ReadAllText(dst & "\inner\i.txt"))
+        Assert.Equal("new", File.ReadAllText(dst & "\a.txt"))
+        Assert.Equal({"inner", "a.txt", "b.txt"}, Names())
+        FM.Hide()
+    End Sub
+
+    <Fact>
+    Public Sub ToggleBookmarkGoesToTheBookmarkAndBack()
+        Dim root As String = NewFolder()
+        Directory.CreateDirectory(root & "\deep\er")
+        File.WriteAllText(root & "\deep\er\needle7.txt", "") : File.WriteAllText(root & "\a.doc", "")
+        Browse(root & "\deep\er", "needle7.txt")
+        Member(FM, "MI_SetBookmark_Click", Nothing, EventArgs.Empty)
+        Browse(root, "a.doc")
+        For Each name As String In {"needle7.txt", "a.doc", "needle7.txt"}
+            Member(FM, "MI_ToggleBookmark_Click", Nothing, EventArgs.Empty)
+            Assert.Equal(name, FL.SelectedItem.name)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub AfterADialogTheListHasTheFocusAndTheMenuFollowsIt()
+        Dim root As String = NewFolder()
+        Directory.CreateDirectory(root & "\docs")
+        File.WriteAllText(root & "\docs.zip", "")
+        FM.Hide()
+        nt.Applications.FileManager.Show(root)
+        Press("B91458")                                   ' File > delete (d+B9B8), on docs
+        Answer(DialogResult.Yes)
+        Application.DoEvents()
+        Assert.True(Ctl(FM, "FileList").Focused)
+        Assert.True(CType(Member(FM, "MI_Unzip"), MenuItem).Enabled)
+        FM.Hide()
+    End Sub
+
 End Class
 
 ''' <summary>
