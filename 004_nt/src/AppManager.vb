@@ -16,6 +16,7 @@ Public Class AppManager
     ''' <summary>Instances in creation order; offers go to the newest first, so the main menu comes last.</summary>
     Private Shared Instances As New List(Of AppManager)
     Private Shared MenuEntries As New List(Of clsMenuEntry)
+    Private Owner As Form
 
     Private Class clsMenuEntry
         Public mi As MenuItem, section As MenuSection, key As Integer
@@ -36,6 +37,7 @@ Public Class AppManager
 
     Public Sub New(ByVal owner As Form)
         Instances.Add(Me)
+        Me.Owner = owner
     End Sub
 
 #Region "menu"
@@ -61,7 +63,12 @@ Public Class AppManager
         End If
     End Sub
 
+    ''' <summary>
+    ''' The owner's form, still shown behind the menu, only comes to the front in the handler;
+    ''' FormReader makes it the active form first.
+    ''' </summary>
     Private Sub MenuItem_Click(ByVal sender As Object, ByVal e As EventArgs)
+        If Owner IsNot Nothing AndAlso Owner.Visible Then FormReader.MakeActive(Owner)
         RaiseEvent On_MenuItemClick(CType(sender, MenuItem))
     End Sub
 

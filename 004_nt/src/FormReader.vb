@@ -453,7 +453,13 @@ Partial Public Class FormReader
         End Get
     End Property
 
-    Private Sub MakeActive()
+    ''' <summary>A form shown already is only brought to the front by its app; its reader becomes the active one here.</summary>
+    Friend Shared Sub MakeActive(ByVal form As Form)
+        Dim r As FormReader = Stack.Find(Function(f) f.pF Is form)
+        If r IsNot Nothing Then r.MakeActive()
+    End Sub
+
+    Friend Sub MakeActive()
         If Stack.Count > 0 AndAlso Stack(Stack.Count - 1) Is Me Then Return
         Stack.Remove(Me)
         Stack.Add(Me)

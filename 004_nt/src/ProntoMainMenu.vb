@@ -255,13 +255,15 @@ Friend Class ProntoMainMenu
 
 
     ''' <summary>
-    ''' Show is called only when hidden, but the form is always brought to the front.
+    ''' Show is called only when hidden, but the form is always brought to the front and made
+    ''' the active form, which takes the keys and gets the Activated event.
     ''' </summary>
     Friend Sub ShowMe()
         If Not Me.Visible Then
             Me.Show()
         End If
         Me.BringToFront()
+        FormReader.MakeActive()
     End Sub
     ''' <summary>
     ''' The menu is announced only while the device is on. The position reset and state sync

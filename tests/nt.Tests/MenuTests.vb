@@ -408,6 +408,28 @@ Public Class MenuTests
     End Sub
 
     <Fact>
+    Public Sub S23AndS3LongBringBackTheMenuAndItsItemTheApp()
+        Dim app As New Windows.Forms.Form, item As New Windows.Forms.MenuItem("menutest app")
+        Dim active As New List(Of Windows.Forms.Form)
+        Dim l As List(Of String) = Lines(Sub()
+                                             Dim fr As New nt.FormReader(app, False)
+                                             Dim am As New nt.AppManager(app)
+                                             am.AddMenuItem(item, nt.AppManager.MenuSection.Apps, 0)
+                                             AddHandler am.On_MenuItemClick, Sub(mi) app.BringToFront()
+                                             nt.Globals.ProntoMenu.Show()
+                                             app.Show()
+                                             For Each k As String In {"S23", "item", "S3 1000"}
+                                                 If k = "item" Then item.PerformClick() : Pump(300) Else Keys(k)
+                                                 active.Add(nt.FormReader.ActiveForm.pF)
+                                             Next
+                                             app.Close()
+                                             nt.Globals.ProntoMenu.Hide()
+                                         End Sub)
+        Assert.Equal(New Windows.Forms.Form() {nt.Globals.ProntoMenu, app, nt.Globals.ProntoMenu}, active)
+        Assert.StartsWith("MI", l.Last())
+    End Sub
+
+    <Fact>
     Public Sub BatteryWarningAndAWriteProtectedCardReachTheUser()
         Dim st As VarioLib.Battery.State = VarioLib.Battery.CurrentState
         Dim l As List(Of String) = Lines(Sub()
