@@ -274,7 +274,7 @@ Partial Public Class FormReader
         Dim s As MenuPresentation.MenuPresentation_Settings = MenuPresentation.settings
         Dim sc As String = ld.ShortcutText(s.ShowScBraille OrElse s.ShowScDevice, s.ShowScQwert)
         Dim acc As String = ""
-        If ld.AccChar <> Nothing Then acc = Strings.General.Brl_AccelPrefix & ld.AccChar & Strings.General.Brl_AccelPostfix
+        If ld.AccChar <> Nothing AndAlso Accelerators.settings.ShowAcceleratorsInBraille Then acc = Strings.General.Brl_AccelPrefix & ld.AccChar & Strings.General.Brl_AccelPostfix
         Dim label As String = ld.braille, content As String = ""
         Dim cc As New clsControl(Me, pF)
         cc.LocData = ld

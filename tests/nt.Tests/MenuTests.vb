@@ -156,6 +156,27 @@ Public Class MenuTests
         Assert.False(New nt.Accelerators.Accelerators_Settings().SpeakAccelerators)
     End Sub
 
+    <Fact>
+    Public Sub AcceleratorsLeaveTheBrailleLineWhenNotShown()
+        Dim shown As New List(Of String)
+        For Each show As Boolean In {False, True}
+            shown.AddRange(Lines(Sub()
+                                     Dim a As New nt.Accelerators
+                                     a.Show()
+                                     a.CB_ShowInBraille.Checked = show
+                                     a.BT_OK.PerformClick()
+                                     Dim f As New Windows.Forms.Form With {.Menu = New Windows.Forms.MainMenu}
+                                     f.Menu.MenuItems.Add("&menu").MenuItems.Add("&item")
+                                     f.Controls.Add(New Windows.Forms.Button With {.Text = "&go"})
+                                     Dim fr As New nt.FormReader(f, False)
+                                     f.Show()
+                                     Keys("S3")
+                                     f.Close()
+                                 End Sub))
+        Next
+        Assert.Equal({"CB go", "MI item", "CBg go", "MIi item"}, shown.Select(Function(t) t.Trim()).Where(Function(t) t.EndsWith(" go") OrElse t.EndsWith(" item")))
+    End Sub
+
     Private Shared Function Item(ByVal f As nt.ControlsPresentation, ByVal i As Integer) As nt.StandardDialogs.SelectAndSortItems.PresentationItem
         Return CType(f.LB_Braille.Items(i), nt.StandardDialogs.SelectAndSortItems.PresentationItem)
     End Function
