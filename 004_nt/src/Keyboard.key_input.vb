@@ -210,7 +210,7 @@ Partial Public Class Keyboard
             End If
 
             'S1 + F1..F8 selects a profile
-            If e.KeyCode >= Keys.F1 AndAlso e.KeyCode <= Keys.F8 AndAlso device_keys.keys_pressed = NT_keys.FNa Then
+            If e.KeyCode >= Keys.F1 AndAlso e.KeyCode <= Keys.F8 AndAlso (device_keys.keys_pressed And Not NT_keys.Phantom) = NT_keys.FNa Then
                 ' The press only arms suppression of the S1 release. The release selects profile 1
                 ' to 8, e.g. F3 gives 3.
                 If e.IsMakeCode Then

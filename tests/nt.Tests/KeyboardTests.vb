@@ -185,12 +185,14 @@ Public Class KeyboardTests
         nt.IOProfiles.IOProfileSettings.List(0) = New nt.IOProfiles.IOProfileSettings(1) With {.G0Warning = Not g0}
         f.Show()
         Try
-            nt.Keyboard.pronto_keys_OnSysKey(1, Now())  ' S1 held on the device, F1 on the PC: profile 1
+            nt.Keyboard.pronto_keys_OnInputChanged(1, Now())  ' S1 held on the device (a key is down, then which), F1 on the PC: profile 1
+            nt.Keyboard.pronto_keys_OnSysKey(1, Now())
             Pump(200)
             Try
                 PcKey(f, Windows.Forms.Keys.F1)
             Finally
                 nt.Keyboard.pronto_keys_OnSysKey(0, Now())
+                nt.Keyboard.pronto_keys_OnInputChanged(0, Now())
                 Pump(200)
             End Try
             Assert.Equal(Not g0, nt.DefaultBrailleCodes.settings.G0Warning)
