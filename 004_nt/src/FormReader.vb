@@ -721,7 +721,7 @@ Partial Public Class FormReader
         Dim k As Keys = e.KeyCode
         If k >= Keys.A AndAlso k <= Keys.Z Then
             ch = ChrW(AscW("a"c) + k - Keys.A)
-            If e.Shift Then ch = Char.ToUpper(ch)
+            If e.Shift AndAlso Not e.Control AndAlso Not e.Alt Then ch = Char.ToUpper(ch)
         ElseIf k >= Keys.D0 AndAlso k <= Keys.D9 AndAlso Not e.Shift Then
             ch = ChrW(AscW("0"c) + k - Keys.D0)
         ElseIf k = Keys.Space Then

@@ -208,4 +208,22 @@ Public Class KeyboardTests
             nt.IOProfiles.IOProfileSettings.Load()
         End Try
     End Sub
+
+    <Fact>
+    Public Sub CtrlShiftVOpensAboutAndShiftVStaysACapital()
+        Dim f As New Windows.Forms.Form
+        Dim fr As New nt.FormReader(f, False), typed As String = ""
+        AddHandler fr.ON_Key, Sub(c As nt.FormReader.clsControl, e As nt.Keyboard.clsPS2Keys) If e.IsMakeCode Then typed &= e.Character
+        f.Show()
+        Try
+            PcKey(f, Windows.Forms.Keys.V Or Windows.Forms.Keys.Shift)
+            PcKey(f, Windows.Forms.Keys.V Or Windows.Forms.Keys.Shift Or Windows.Forms.Keys.Control)
+            Dim about As nt.Versions = Windows.Forms.Application.OpenForms.OfType(Of nt.Versions)().FirstOrDefault(Function(v) v.Visible)
+            Assert.NotNull(about)
+            about.Hide()
+            Assert.Equal("V", typed)
+        Finally
+            f.Close()
+        End Try
+    End Sub
 End Class
