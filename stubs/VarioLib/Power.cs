@@ -1,7 +1,7 @@
 // Stand-in for the device library VarioLib (the note-taker's own hardware library, which can't be had here).
 // This file: power, battery, clock and audio levels. Suspend sleeps no machine: it wakes the program at once, as a
 // press of the power button would, from a thread of its own. Battery, volume and mute are plain values that the
-// program (or a test) reads and sets; the clock is this machine's clock, set by keeping an offset to it.
+// program (or a test, or the lines "mains" and "battery" of VarioUltraInputEx.cs) reads and sets; the clock is this machine's clock, set by keeping an offset to it.
 using System;
 using System.Threading;
 

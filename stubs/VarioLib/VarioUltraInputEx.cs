@@ -2,7 +2,8 @@
 // This file: the device's keys and switches. A background thread reads standard input, one chord a line in the
 // notation the program prints for chords (Keyboard.clsDeviceKeys.DeviceKeyString), e.g. "B9123" (left thumb with
 // dots 1 2 3), "S3 600" (system key 3 held 600 ms), "W5", "D12", "R", "P7" (routing key over cell 7); and "mode on",
-// "lock off", "connect BT1 name", "disconnect USB", "pairing 00:11:22:33:44:55". Lines are handled on the program's UI
+// "lock off", "connect BT1 name", "disconnect USB", "pairing 00:11:22:33:44:55", "mains off" (the charger unplugged) and
+// "battery 4" (the battery's charge in percent, 0 = empty; below 100 on mains it charges). Lines are handled on the program's UI
 // thread once its message loop runs, and a chord's keys stay down for their hold time. Input(line) does the same at once
 // for tests (the keys come up by their time stamps).
 using System;
@@ -130,6 +131,17 @@ namespace VarioLib
                 bool on = w[1] == "on";
                 if (cmd == "mode") { DeviceButtons.ModeSwitch = on; OnModeSwitch?.Invoke(on, ts); }
                 else OnLockSwitch?.Invoke(on, ts);
+                return true;
+            }
+            Battery.State bat = Battery.CurrentState;
+            int percent = bat.EnergyAvailablePercent;
+            if (w.Length == 2 && ((cmd == "mains" && (w[1] == "on" || w[1] == "off")) || (cmd == "battery" && int.TryParse(w[1], out percent) && percent >= 0 && percent <= 100)))
+            {
+                if (cmd == "mains") bat.ACConnected = w[1] == "on";
+                bat.EnergyAvailablePercent = percent;
+                bat.EnergyAvailable = bat.TotalCapacity * percent / 100;
+                bat.BatteryEmpty = percent == 0;
+                bat.Charging = bat.ACConnected && percent < 100;
                 return true;
             }
             BrailleDisplayMode.Channels ch;

@@ -452,23 +452,20 @@ Public Class MenuTests
 
     <Fact>
     Public Sub BatteryWarningAndAWriteProtectedCardReachTheUser()
-        Dim st As VarioLib.Battery.State = VarioLib.Battery.CurrentState
         Dim l As List(Of String) = Lines(Sub()
                                              Try
-                                                 st.ACConnected = False
-                                                 st.EnergyAvailablePercent = 20
-                                                 Pump(2200)
-                                                 st.EnergyAvailablePercent = 4
-                                                 Pump(2200)
+                                                 Keys("mains off", "battery 20") : Pump(1100)
+                                                 Keys("battery 4") : Pump(1100)
+                                                 Keys("mains on", "battery 2") : Pump(1100)  ' no warning on mains
                                              Finally
-                                                 st.ACConnected = True
-                                                 st.EnergyAvailablePercent = 100
+                                                 Keys("mains on", "battery 100")
                                              End Try
                                              ' /proc takes no new file, as a write-protected card.
                                              nt.Globals.version_Image = VarioLib.DeviceInfo.OSVersion
                                              GetType(nt.AppManager).GetMethod("RaiseMediaChanged", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(MenuMember("AppManager"), New Object() {"/proc", True})
                                          End Sub)
         Assert.Contains(l, Function(s) s.Contains(nt.Power.Power_Strings.accu_warn_X_percent_brl.Replace("_X_", "4")))
+        Assert.DoesNotContain(l, Function(s) s.Contains(nt.Power.Power_Strings.accu_warn_X_percent_brl.Replace("_X_", "2")))
         Assert.Contains(l, Function(s) s.Contains(nt.Strings.General.Msg_StorageMediaIsWriteprotected))
     End Sub
 End Class
