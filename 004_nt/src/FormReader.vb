@@ -132,7 +132,7 @@ Partial Public Class FormReader
             Dim label As String = LocData.braille
             FR.RaiseBrailleOut(Me, content, label)
             Dim acc As String = ""
-            If LocData.AccChar <> Nothing Then acc = Strings.General.Brl_AccelPrefix & LocData.AccChar & Strings.General.Brl_AccelPostfix
+            If LocData.AccChar <> Nothing AndAlso Accelerators.settings.ShowAcceleratorsInBraille Then acc = Strings.General.Brl_AccelPrefix & LocData.AccChar & Strings.General.Brl_AccelPostfix
             Dim index As String = "", count As String = ""
             If TypeOf C Is ListBox Then
                 index = (CType(C, ListBox).SelectedIndex + 1).ToString
@@ -453,7 +453,13 @@ Partial Public Class FormReader
         End Get
     End Property
 
-    Private Sub MakeActive()
+    ''' <summary>A form shown already is only brought to the front by its app; its reader becomes the active one here.</summary>
+    Friend Shared Sub MakeActive(ByVal form As Form)
+        Dim r As FormReader = Stack.Find(Function(f) f.pF Is form)
+        If r IsNot Nothing Then r.MakeActive()
+    End Sub
+
+    Friend Sub MakeActive()
         If Stack.Count > 0 AndAlso Stack(Stack.Count - 1) Is Me Then Return
         Stack.Remove(Me)
         Stack.Add(Me)
@@ -715,7 +721,7 @@ Partial Public Class FormReader
         Dim k As Keys = e.KeyCode
         If k >= Keys.A AndAlso k <= Keys.Z Then
             ch = ChrW(AscW("a"c) + k - Keys.A)
-            If e.Shift Then ch = Char.ToUpper(ch)
+            If e.Shift AndAlso Not e.Control AndAlso Not e.Alt Then ch = Char.ToUpper(ch)
         ElseIf k >= Keys.D0 AndAlso k <= Keys.D9 AndAlso Not e.Shift Then
             ch = ChrW(AscW("0"c) + k - Keys.D0)
         ElseIf k = Keys.Space Then

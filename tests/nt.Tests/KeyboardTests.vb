@@ -185,12 +185,14 @@ Public Class KeyboardTests
         nt.IOProfiles.IOProfileSettings.List(0) = New nt.IOProfiles.IOProfileSettings(1) With {.G0Warning = Not g0}
         f.Show()
         Try
-            nt.Keyboard.pronto_keys_OnSysKey(1, Now())  ' S1 held on the device, F1 on the PC: profile 1
+            nt.Keyboard.pronto_keys_OnInputChanged(1, Now())  ' S1 held on the device (a key is down, then which), F1 on the PC: profile 1
+            nt.Keyboard.pronto_keys_OnSysKey(1, Now())
             Pump(200)
             Try
                 PcKey(f, Windows.Forms.Keys.F1)
             Finally
                 nt.Keyboard.pronto_keys_OnSysKey(0, Now())
+                nt.Keyboard.pronto_keys_OnInputChanged(0, Now())
                 Pump(200)
             End Try
             Assert.Equal(Not g0, nt.DefaultBrailleCodes.settings.G0Warning)
@@ -204,6 +206,24 @@ Public Class KeyboardTests
             nt.DefaultBrailleCodes.settings.G0Warning = g0
             nt.DefaultBrailleCodes.settings.save()
             nt.IOProfiles.IOProfileSettings.Load()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub CtrlShiftVOpensAboutAndShiftVStaysACapital()
+        Dim f As New Windows.Forms.Form
+        Dim fr As New nt.FormReader(f, False), typed As String = ""
+        AddHandler fr.ON_Key, Sub(c As nt.FormReader.clsControl, e As nt.Keyboard.clsPS2Keys) If e.IsMakeCode Then typed &= e.Character
+        f.Show()
+        Try
+            PcKey(f, Windows.Forms.Keys.V Or Windows.Forms.Keys.Shift)
+            PcKey(f, Windows.Forms.Keys.V Or Windows.Forms.Keys.Shift Or Windows.Forms.Keys.Control)
+            Dim about As nt.Versions = Windows.Forms.Application.OpenForms.OfType(Of nt.Versions)().FirstOrDefault(Function(v) v.Visible)
+            Assert.NotNull(about)
+            about.Hide()
+            Assert.Equal("V", typed)
+        Finally
+            f.Close()
         End Try
     End Sub
 End Class

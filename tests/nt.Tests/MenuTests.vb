@@ -156,6 +156,27 @@ Public Class MenuTests
         Assert.False(New nt.Accelerators.Accelerators_Settings().SpeakAccelerators)
     End Sub
 
+    <Fact>
+    Public Sub AcceleratorsLeaveTheBrailleLineWhenNotShown()
+        Dim shown As New List(Of String)
+        For Each show As Boolean In {False, True}
+            shown.AddRange(Lines(Sub()
+                                     Dim a As New nt.Accelerators
+                                     a.Show()
+                                     a.CB_ShowInBraille.Checked = show
+                                     a.BT_OK.PerformClick()
+                                     Dim f As New Windows.Forms.Form With {.Menu = New Windows.Forms.MainMenu}
+                                     f.Menu.MenuItems.Add("&menu").MenuItems.Add("&item")
+                                     f.Controls.Add(New Windows.Forms.Button With {.Text = "&go"})
+                                     Dim fr As New nt.FormReader(f, False)
+                                     f.Show()
+                                     Keys("S3")
+                                     f.Close()
+                                 End Sub))
+        Next
+        Assert.Equal({"CB go", "MI item", "CBg go", "MIi item"}, shown.Select(Function(t) t.Trim()).Where(Function(t) t.EndsWith(" go") OrElse t.EndsWith(" item")))
+    End Sub
+
     Private Shared Function Item(ByVal f As nt.ControlsPresentation, ByVal i As Integer) As nt.StandardDialogs.SelectAndSortItems.PresentationItem
         Return CType(f.LB_Braille.Items(i), nt.StandardDialogs.SelectAndSortItems.PresentationItem)
     End Function
@@ -408,24 +429,43 @@ Public Class MenuTests
     End Sub
 
     <Fact>
+    Public Sub S23AndS3LongBringBackTheMenuAndItsItemTheApp()
+        Dim app As New Windows.Forms.Form, item As New Windows.Forms.MenuItem("menutest app")
+        Dim active As New List(Of Windows.Forms.Form)
+        Dim l As List(Of String) = Lines(Sub()
+                                             Dim fr As New nt.FormReader(app, False)
+                                             Dim am As New nt.AppManager(app)
+                                             am.AddMenuItem(item, nt.AppManager.MenuSection.Apps, 0)
+                                             AddHandler am.On_MenuItemClick, Sub(mi) app.BringToFront()
+                                             nt.Globals.ProntoMenu.Show()
+                                             app.Show()
+                                             For Each k As String In {"S23", "item", "S3 1000"}
+                                                 If k = "item" Then item.PerformClick() : Pump(300) Else Keys(k)
+                                                 active.Add(nt.FormReader.ActiveForm.pF)
+                                             Next
+                                             app.Close()
+                                             nt.Globals.ProntoMenu.Hide()
+                                         End Sub)
+        Assert.Equal(New Windows.Forms.Form() {nt.Globals.ProntoMenu, app, nt.Globals.ProntoMenu}, active)
+        Assert.StartsWith("MI", l.Last())
+    End Sub
+
+    <Fact>
     Public Sub BatteryWarningAndAWriteProtectedCardReachTheUser()
-        Dim st As VarioLib.Battery.State = VarioLib.Battery.CurrentState
         Dim l As List(Of String) = Lines(Sub()
                                              Try
-                                                 st.ACConnected = False
-                                                 st.EnergyAvailablePercent = 20
-                                                 Pump(2200)
-                                                 st.EnergyAvailablePercent = 4
-                                                 Pump(2200)
+                                                 Keys("mains off", "battery 20") : Pump(1100)
+                                                 Keys("battery 4") : Pump(1100)
+                                                 Keys("mains on", "battery 2") : Pump(1100)  ' no warning on mains
                                              Finally
-                                                 st.ACConnected = True
-                                                 st.EnergyAvailablePercent = 100
+                                                 Keys("mains on", "battery 100")
                                              End Try
                                              ' /proc takes no new file, as a write-protected card.
                                              nt.Globals.version_Image = VarioLib.DeviceInfo.OSVersion
                                              GetType(nt.AppManager).GetMethod("RaiseMediaChanged", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(MenuMember("AppManager"), New Object() {"/proc", True})
                                          End Sub)
         Assert.Contains(l, Function(s) s.Contains(nt.Power.Power_Strings.accu_warn_X_percent_brl.Replace("_X_", "4")))
+        Assert.DoesNotContain(l, Function(s) s.Contains(nt.Power.Power_Strings.accu_warn_X_percent_brl.Replace("_X_", "2")))
         Assert.Contains(l, Function(s) s.Contains(nt.Strings.General.Msg_StorageMediaIsWriteprotected))
     End Sub
 End Class
