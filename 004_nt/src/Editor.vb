@@ -1226,7 +1226,10 @@ Partial Public Class Editor
         TB.save_metadata(FParam.fullname)
     End Sub
     Private Sub DoJumpBookmark()
-        If TB.JumpToBookmark Then Exit Sub
+        If TB.JumpToBookmark Then
+            TB.ShowText()
+            Exit Sub
+        End If
         StandardDialogs.MsgBox.ShowHint(str.Sp_NoValidBookmark, StandardDialogs.MsgBox.enHintType.hint)
     End Sub
 

@@ -240,6 +240,20 @@ Public Class EditorTests
     End Sub
 
     <Fact>
+    Public Sub JumpToBookmarkShowsTheBookmarkedPlaceAtOnce()
+        Dim f As String = Path.Combine(dir, "jump.txt")
+        File.WriteAllText(f, String.Join(" ", Enumerable.Range(1, 30).Select(Function(i) "word" & i)))
+        Open(f)
+        Key(Keys.Control Or Keys.Home) : Key(Keys.Control Or Keys.Right)
+        ed.MI_SetBookmark.PerformClick()
+        Key(Keys.Control Or Keys.End)
+        TB.ShowText()                                              ' as the editor's key path does after a key
+        ed.MI_JumpBookmark.PerformClick()
+        Assert.StartsWith("word1 word2", ed.Tb_BrailleMonitor.Text)
+        Assert.Equal(6, ed.Tb_BrailleMonitor.SelectionStart)      ' the cursor
+    End Sub
+
+    <Fact>
     Public Sub DeletingASentenceAsksFirst()
         Dim f As String = Path.Combine(dir, "del.txt")
         File.WriteAllText(f, "One. Two. Three.")
