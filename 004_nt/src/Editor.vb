@@ -682,6 +682,7 @@ Partial Public Class Editor
     Private Sub frmGrade2Input_done(ByVal result As System.Windows.Forms.DialogResult, ByVal old_txt As String, ByVal old_ptxt As Int32, ByVal old_cursor As Int32, ByVal new_txt As String)
         TB.replace(old_ptxt, old_txt.Length, new_txt)
         TB.cursor = old_ptxt + new_txt.Length
+        TB.ShowText()
     End Sub
 
 #End Region

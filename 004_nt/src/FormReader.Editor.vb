@@ -39,7 +39,8 @@ Partial Public Class FormReader
             If _RTB Is Nothing Then Return False
             If ie Is Nothing Then ie = New Keyboard.clsDeviceKeys
             Dim ret As Boolean = _RTB.putKey(ie, keydata, ch)
-            _RTB.ShowText()
+            ' A key can open a dialog (grade-2 word, delete question), which keeps the line.
+            If FR.Active Then _RTB.ShowText()
             Return ret
         End Function
 

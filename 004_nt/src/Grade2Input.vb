@@ -21,6 +21,7 @@ Friend Class Grade2Input
         Me.txt = txt : Me.ptxt = ptxt : Me.cur = cur
         L_Typed.Text = txt
         TB_Word.Text = clsGrade2Translator.Contract(txt, True) & NewTxt
+        TB_Word.Select(TB_Word.TextLength, 0) ' the cells typed next follow the word
         MyBase.Show()
         TB_Word.Focus()
     End Sub

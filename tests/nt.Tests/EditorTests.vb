@@ -360,4 +360,22 @@ Public Class EditorTests
         nt.EditorSettings.TypeContracted = False
         Assert.Equal("house and", Text)
     End Sub
+
+    <Fact>
+    Public Sub CellsTypedInTheGrade2WordDialogFollowTheWord()
+        Dim f As String = Path.Combine(dir, "typed2.txt")
+        File.WriteAllText(f, "")
+        Open(f)
+        nt.EditorSettings.TypeContracted = True
+        For Each k As nt.NT_keys In {nt.NT_keys.dot1 Or nt.NT_keys.dot6, nt.NT_keys.dot1, nt.NT_keys.dot2 Or nt.NT_keys.dot4, nt.NT_keys.dot1 Or nt.NT_keys.dot3 Or nt.NT_keys.dot4 Or nt.NT_keys.dot5}
+            Dim ie As New nt.Keyboard.clsDeviceKeys With {.device_keys = k}, consumed As Boolean
+            nt.FormReader.UnobtrusiveMessage.ProntoKeyInfo(ie, consumed)   ' as the keyboard passes keys on: a hint ends,
+            nt.FormReader.ProntoKeyInfo(ie)                                 ' then the form in front gets ch, then a, i, n
+            Assert.Contains("*", ed.Tb_BrailleMonitor.Text)                  ' the line keeps the dialog's word (ch)
+        Next
+        Dlg(Of nt.Grade2Input)().BT_OK.PerformClick()
+        nt.EditorSettings.TypeContracted = False
+        Assert.Equal("chain", Text)
+        Assert.StartsWith("chain", ed.Tb_BrailleMonitor.Text)
+    End Sub
 End Class
