@@ -317,6 +317,24 @@ Public Class EditorTests
         Assert.Equal("The house and the child.", Text)
     End Sub
     <Fact>
+    Public Sub ContractedTextIsShownAndTypedInLiblouisDots()
+        Dim f As String = Path.Combine(dir, "dots.txt")
+        File.WriteAllText(f, ",k is p{}1 & p l x4 ")   ' liblouis' en-ueb-g2.ctb for "Knowledge is power, and people like it."
+        nt.EditorSettings.ReadContracted = False : nt.EditorSettings.TypeContracted = False   ' the line and the keys take the file's own cells
+        Open(f)
+        Key(Keys.Control Or Keys.End)
+        For Each k As nt.NT_keys In {nt.NT_keys.dot1 Or nt.NT_keys.dot2 Or nt.NT_keys.dot3 Or nt.NT_keys.dot4, nt.NT_keys.dot2 Or nt.NT_keys.dot4 Or nt.NT_keys.dot6, nt.NT_keys.dot1 Or nt.NT_keys.dot2 Or nt.NT_keys.dot4 Or nt.NT_keys.dot5 Or nt.NT_keys.dot6, nt.NT_keys.dot2}
+            Chord(k)                                                        ' p ow er , on the braille keys
+        Next
+        TB.ShowText()
+        Dim line As Object = GetType(VarioLib.Braille).GetField("shown", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(nt.Braille.BrlDev_intern.GetProntolibBrl())
+        Assert.StartsWith("⠠⠅⠀⠊⠎⠀⠏⠪⠻⠂⠀⠯⠀⠏⠀⠇⠀⠭⠲⠀⠏⠪⠻⠂", CStr(line), StringComparison.Ordinal)   ' liblouis' dots for it (dotsIO)
+        ed.MI_Grade2Decontract.PerformClick()
+        Dlg(Of nt.StandardDialogs.MsgBox)().BtOK.PerformClick()
+        Assert.Equal("Knowledge is power, and people like it. power,", Text)
+    End Sub
+
+    <Fact>
     Public Sub InsertDateAndTimeWriteTheClockAtTheCursor()
         Dim f As String = Path.Combine(dir, "date.txt")
         File.WriteAllText(f, "x")
@@ -339,7 +357,7 @@ Public Class EditorTests
         g.BT_OK.PerformClick()
         TB.ShowText()
         nt.EditorSettings.ReadContracted = False
-        Assert.Contains("h\se & ! *4", ed.Tb_BrailleMonitor.Text)   ' liblouis' grade 2 in the device's braille table
+        Assert.Contains("h|se & ! *4", ed.Tb_BrailleMonitor.Text)   ' liblouis' grade 2 in the device's braille table
     End Sub
     <Fact>
     Public Sub TypingContractedPutsThePrintWordInTheText()
