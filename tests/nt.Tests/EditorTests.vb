@@ -250,6 +250,20 @@ Public Class EditorTests
     End Sub
 
     <Fact>
+    Public Sub JumpToBookmarkShowsTheBookmarkedPlaceAtOnce()
+        Dim f As String = Path.Combine(dir, "jump.txt")
+        File.WriteAllText(f, String.Join(" ", Enumerable.Range(1, 30).Select(Function(i) "word" & i)))
+        Open(f)
+        Key(Keys.Control Or Keys.Home) : Key(Keys.Control Or Keys.Right)
+        ed.MI_SetBookmark.PerformClick()
+        Key(Keys.Control Or Keys.End)
+        TB.ShowText()                                              ' as the editor's key path does after a key
+        ed.MI_JumpBookmark.PerformClick()
+        Assert.StartsWith("word1 word2", ed.Tb_BrailleMonitor.Text)
+        Assert.Equal(6, ed.Tb_BrailleMonitor.SelectionStart)      ' the cursor
+    End Sub
+
+    <Fact>
     Public Sub DeletingASentenceAsksFirst()
         Dim f As String = Path.Combine(dir, "del.txt")
         File.WriteAllText(f, "One. Two. Three.")
@@ -313,6 +327,24 @@ Public Class EditorTests
         Assert.Equal("The house and the child.", Text)
     End Sub
     <Fact>
+    Public Sub ContractedTextIsShownAndTypedInLiblouisDots()
+        Dim f As String = Path.Combine(dir, "dots.txt")
+        File.WriteAllText(f, ",k is p{}1 & p l x4 ")   ' liblouis' en-ueb-g2.ctb for "Knowledge is power, and people like it."
+        nt.EditorSettings.ReadContracted = False : nt.EditorSettings.TypeContracted = False   ' the line and the keys take the file's own cells
+        Open(f)
+        Key(Keys.Control Or Keys.End)
+        For Each k As nt.NT_keys In {nt.NT_keys.dot1 Or nt.NT_keys.dot2 Or nt.NT_keys.dot3 Or nt.NT_keys.dot4, nt.NT_keys.dot2 Or nt.NT_keys.dot4 Or nt.NT_keys.dot6, nt.NT_keys.dot1 Or nt.NT_keys.dot2 Or nt.NT_keys.dot4 Or nt.NT_keys.dot5 Or nt.NT_keys.dot6, nt.NT_keys.dot2}
+            Chord(k)                                                        ' p ow er , on the braille keys
+        Next
+        TB.ShowText()
+        Dim line As Object = GetType(VarioLib.Braille).GetField("shown", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(nt.Braille.BrlDev_intern.GetProntolibBrl())
+        Assert.StartsWith("⠠⠅⠀⠊⠎⠀⠏⠪⠻⠂⠀⠯⠀⠏⠀⠇⠀⠭⠲⠀⠏⠪⠻⠂", CStr(line), StringComparison.Ordinal)   ' liblouis' dots for it (dotsIO)
+        ed.MI_Grade2Decontract.PerformClick()
+        Dlg(Of nt.StandardDialogs.MsgBox)().BtOK.PerformClick()
+        Assert.Equal("Knowledge is power, and people like it. power,", Text)
+    End Sub
+
+    <Fact>
     Public Sub InsertDateAndTimeWriteTheClockAtTheCursor()
         Dim f As String = Path.Combine(dir, "date.txt")
         File.WriteAllText(f, "x")
@@ -335,7 +367,7 @@ Public Class EditorTests
         g.BT_OK.PerformClick()
         TB.ShowText()
         nt.EditorSettings.ReadContracted = False
-        Assert.Contains("h\se & ! *4", ed.Tb_BrailleMonitor.Text)   ' liblouis' grade 2 in the device's braille table
+        Assert.Contains("h|se & ! *4", ed.Tb_BrailleMonitor.Text)   ' liblouis' grade 2 in the device's braille table
     End Sub
     <Fact>
     Public Sub TypingContractedPutsThePrintWordInTheText()
@@ -355,5 +387,23 @@ Public Class EditorTests
         Dlg(Of nt.Grade2Input)().BT_OK.PerformClick()
         nt.EditorSettings.TypeContracted = False
         Assert.Equal("house and", Text)
+    End Sub
+
+    <Fact>
+    Public Sub CellsTypedInTheGrade2WordDialogFollowTheWord()
+        Dim f As String = Path.Combine(dir, "typed2.txt")
+        File.WriteAllText(f, "")
+        Open(f)
+        nt.EditorSettings.TypeContracted = True
+        For Each k As nt.NT_keys In {nt.NT_keys.dot1 Or nt.NT_keys.dot6, nt.NT_keys.dot1, nt.NT_keys.dot2 Or nt.NT_keys.dot4, nt.NT_keys.dot1 Or nt.NT_keys.dot3 Or nt.NT_keys.dot4 Or nt.NT_keys.dot5}
+            Dim ie As New nt.Keyboard.clsDeviceKeys With {.device_keys = k}, consumed As Boolean
+            nt.FormReader.UnobtrusiveMessage.ProntoKeyInfo(ie, consumed)   ' as the keyboard passes keys on: a hint ends,
+            nt.FormReader.ProntoKeyInfo(ie)                                 ' then the form in front gets ch, then a, i, n
+            Assert.Contains("*", ed.Tb_BrailleMonitor.Text)                  ' the line keeps the dialog's word (ch)
+        Next
+        Dlg(Of nt.Grade2Input)().BT_OK.PerformClick()
+        nt.EditorSettings.TypeContracted = False
+        Assert.Equal("chain", Text)
+        Assert.StartsWith("chain", ed.Tb_BrailleMonitor.Text)
     End Sub
 End Class
