@@ -10,9 +10,10 @@ Friend Class clsGrade2Translator
 #Region "regular"
     ''' <summary>
     ''' Parallel lists with matching indexes caching up to 20 recent contractions. They are valid
-    ''' only for LastCTranslator.
+    ''' only for LastCTranslator and the output form LastCUnicode.
     ''' </summary>
     Private Shared LastCTranslator As GradeTwo = Nothing
+    Private Shared LastCUnicode As Boolean = False
     Private Shared LastCOrigWords As New ArrayList
     Private Shared LastCTranslWords As New ArrayList
 
@@ -32,6 +33,8 @@ Friend Class clsGrade2Translator
         If ActualTranslator Is Nothing Then Return UncontractedText
 
         Dim ctext As String = ""
+        ' Unicode braille and the translator's text don't share the cache: the other form starts it anew.
+        If OutputBrailleUnicode <> LastCUnicode Then LastCTranslator = Nothing : LastCUnicode = OutputBrailleUnicode
         ' On a hit the entry is removed and re-added at the end by RememberContraction, so
         ' recently used words survive longest.
         If Not CheckLastContractedWords(ActualTranslator, UncontractedText, ctext) Then

@@ -368,6 +368,9 @@ Public Class EditorTests
         TB.ShowText()
         nt.EditorSettings.ReadContracted = False
         Assert.Contains("h|se & ! *4", ed.Tb_BrailleMonitor.Text)   ' liblouis' grade 2 in the device's braille table
+        ed.MI_Grade2Contract.PerformClick()                            ' the words just shown are written as liblouis' text
+        Dlg(Of nt.StandardDialogs.MsgBox)().BtOK.PerformClick()
+        Assert.Equal(",! h|se & ! *4", Text)
     End Sub
     <Fact>
     Public Sub TypingContractedPutsThePrintWordInTheText()
