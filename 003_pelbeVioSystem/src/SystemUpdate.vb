@@ -124,7 +124,10 @@ Public Class SystemUpdate
 
         'search all sd-cards if they exist
         dir = New IO.DirectoryInfo("\")
-        For Each subdir As IO.DirectoryInfo In dir.GetDirectories("stick*")
+        ' The device's file system ignores case, so \Stick, \Stick2 ... match "stick*"; here the
+        ' names are compared without case.
+        For Each subdir As IO.DirectoryInfo In dir.GetDirectories()
+            If Not subdir.Name.ToLower.StartsWith("stick") Then Continue For
             dir = subdir
             Dim name As String
             Dim item As clsFileData

@@ -72,7 +72,8 @@ Public Class SystemToolsTests
         Dim su As Object = Member(GetType(SystemTools), "TheUpdate")
         MenuClick("Update software")
         Dim lb As ListBox = CType(Member(su, "LB_UpdateFiles"), ListBox)
-        lb.SelectedIndex = lb.Items.Cast(Of Object).ToList.FindIndex(Function(i) i.ToString = "fd " & Path.GetFileNameWithoutExtension(zip).Substring(13))
+        Dim prefix As String = If(zip.StartsWith(nt.Strings.Pathes.Stick), "st ", "fd ")
+        lb.SelectedIndex = lb.Items.Cast(Of Object).ToList.FindIndex(Function(i) i.ToString = prefix & Path.GetFileNameWithoutExtension(zip).Substring(13))
         Assert.True(lb.SelectedIndex >= 0)
         CType(Member(su, "BT_Open"), Button).PerformClick()
         Dim upd As clsUpdate = CType(Member(GetType(SystemUpdate), "frmUpdate"), clsUpdate)
@@ -99,6 +100,25 @@ Public Class SystemToolsTests
         Finally
             File.Delete(zip)
             RestoreProgramFolder()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub UpdateZipOnAStickIsListedBesideTheFlashdiskOneAndPrepared()
+        Dim fd As String = nt.Strings.Pathes.Flashdisk & "\vario_update_test_fd.zip"
+        Dim st As String = nt.Strings.Pathes.Stick & "\vario_update_test_st.zip"
+        Dim madeStick As Boolean = Not Directory.Exists(nt.Strings.Pathes.Stick)
+        MakeUpdateZip(fd, "CBF43926")
+        MakeUpdateZip(st, "CBF43926")
+        Try
+            Dim upd As clsUpdate = OpenAndPrepare(st)
+            Dim lb As ListBox = CType(Member(Member(GetType(SystemTools), "TheUpdate"), "LB_UpdateFiles"), ListBox)
+            Assert.Contains("fd test_fd", lb.Items.Cast(Of Object).Select(Function(i) i.ToString))
+            Assert.Equal(Text("status_readyForInstall"), CType(Member(upd, "TB_Status"), TextBox).Text)
+        Finally
+            File.Delete(fd)
+            File.Delete(st)
+            If madeStick Then Directory.Delete(nt.Strings.Pathes.Stick)
         End Try
     End Sub
 
