@@ -145,7 +145,9 @@ Public Class Cleanup
     End Sub
 
     Private Sub checkOrDeleteVUBackups(ByVal delete As Boolean, ByRef cnt As Integer, ByRef size As Long)
-        checkOrDeleteFolders("\", "VarioUltra_*_old", delete, cnt, size)
+        ' The update sets the program folder aside beside itself as <folder>_<time stamp>_old; on the
+        ' device that is \VarioUltra_*_old at the root.
+        checkOrDeleteFolders(Path.GetDirectoryName(nt.Strings.Pathes.Local), Path.GetFileName(nt.Strings.Pathes.Local) & "_*_old", delete, cnt, size)
     End Sub
 
     Private Sub checkOrDeleteTempAndLog(ByVal delete As Boolean, ByRef cnt As Integer, ByRef size As Long)

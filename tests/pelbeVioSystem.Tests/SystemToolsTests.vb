@@ -162,8 +162,6 @@ Public Class SystemToolsTests
     <Fact>
     Public Sub CleanupListsOldBackupsAndTempAndRemovesTheTickedOnes()
         File.WriteAllText("\nk_test.old", New String("x"c, 3000))
-        Directory.CreateDirectory("\VarioUltra_test_old")
-        File.WriteAllText("\VarioUltra_test_old\a.txt", New String("x"c, 2048))
         Directory.CreateDirectory("\Temp\cleanuptest")
         Try
             Dim cl As Object = Member(GetType(SystemTools), "TheCleanup")
@@ -171,18 +169,38 @@ Public Class SystemToolsTests
             Assert.Contains("kB", CType(Member(cl, "TB_Info"), TextBox).Text)
             Assert.True(CType(Member(cl, "CB_Temp"), CheckBox).Enabled)
             ' Temp is left alone here: other parts' tests may be using it at the same time.
-            For Each cb As String In New String() {"CB_OsBackups", "CB_SoftwareBackups"}
-                Assert.True(CType(Member(cl, cb), CheckBox).Enabled)
-                Click(CType(Member(cl, cb), CheckBox))
-            Next
+            Assert.True(CType(Member(cl, "CB_OsBackups"), CheckBox).Enabled)
+            Click(CType(Member(cl, "CB_OsBackups"), CheckBox))
             CType(Member(cl, "BT_CleanupNow"), Button).PerformClick()
 
             Assert.False(File.Exists("\nk_test.old"))
-            Assert.False(Directory.Exists("\VarioUltra_test_old"))
             Assert.True(Directory.Exists("\Temp\cleanuptest"))
         Finally
             File.Delete("\nk_test.old")
             Directory.Delete("\Temp\cleanuptest")
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub CleanupRemovesTheProgramFolderThatAnUpdateSetAside()
+        Dim zip As String = nt.Strings.Pathes.Flashdisk & "\vario_update_test_backup.zip"
+        MakeUpdateZip(zip, "CBF43926")
+        Try
+            CType(Member(OpenAndPrepare(zip), "BT_UpdateNow"), Button).PerformClick()
+            Dim cl As Object = Member(GetType(SystemTools), "TheCleanup")
+            Dim backups As CheckBox = CType(Member(cl, "CB_SoftwareBackups"), CheckBox)
+            MenuClick("Cleanup memory")
+            Assert.True(backups.Enabled)
+            Click(backups)
+            CType(Member(cl, "BT_CleanupNow"), Button).PerformClick()
+
+            Dim local As String = Path.GetFullPath(nt.Strings.Pathes.Local)
+            Assert.Empty(Directory.GetDirectories(Path.GetDirectoryName(local), Path.GetFileName(local) & "_*_old"))
+            MenuClick("Cleanup memory")
+            Assert.False(backups.Enabled)
+        Finally
+            File.Delete(zip)
+            RestoreProgramFolder()
         End Try
     End Sub
 
