@@ -187,13 +187,7 @@ Public Class SystemToolsTests
         MakeUpdateZip(zip, "CBF43926")
         Try
             CType(Member(OpenAndPrepare(zip), "BT_UpdateNow"), Button).PerformClick()
-            Dim cl As Object = Member(GetType(SystemTools), "TheCleanup")
-            Dim backups As CheckBox = CType(Member(cl, "CB_SoftwareBackups"), CheckBox)
-            MenuClick("Cleanup memory")
-            Assert.True(backups.Enabled)
-            Click(backups)
-            CType(Member(cl, "BT_CleanupNow"), Button).PerformClick()
-
+            Dim backups As CheckBox = CleanupTicking("CB_SoftwareBackups")
             Dim local As String = Path.GetFullPath(nt.Strings.Pathes.Local)
             Assert.Empty(Directory.GetDirectories(Path.GetDirectoryName(local), Path.GetFileName(local) & "_*_old"))
             MenuClick("Cleanup memory")
@@ -202,6 +196,46 @@ Public Class SystemToolsTests
             File.Delete(zip)
             RestoreProgramFolder()
         End Try
+    End Sub
+
+    <Fact>
+    Public Sub CleanupRemovesTheMetadataOfADeletedFileAfterARestart()
+        Dim f As String = Path.Combine(Path.GetTempPath(), "pelbeVioSystem.Tests", "gone.txt")
+        File.WriteAllText(f, "abc")
+        nt.Tools.FileMetaData.SetData(New nt.Tools.FileMetaData.clsObjData(f) With {.cursor = 2})
+        Pump()
+        File.Delete(f)
+        Restart()
+        CleanupTicking("CB_MetadataUnavailable")
+        Pump()
+        Restart()
+        Assert.Null(nt.Tools.FileMetaData.GetData(f))
+    End Sub
+
+    ''' <summary>Opens Cleanup memory, ticks the box (which must be enabled) and cleans up; returns the box.</summary>
+    Private Shared Function CleanupTicking(ByVal box As String) As CheckBox
+        Dim cl As Object = Member(GetType(SystemTools), "TheCleanup")
+        Dim cb As CheckBox = CType(Member(cl, box), CheckBox)
+        MenuClick("Cleanup memory")
+        Assert.True(cb.Enabled)
+        Click(cb)
+        CType(Member(cl, "BT_CleanupNow"), Button).PerformClick()
+        Return cb
+    End Function
+
+    ''' <summary>Lets the timers run: FileMetaData.xml is written on one.</summary>
+    Private Shared Sub Pump()
+        For i As Integer = 1 To 20
+            Application.DoEvents()
+            Threading.Thread.Sleep(10)
+        Next
+    End Sub
+
+    ''' <summary>A restart as FileMetaData sees it: its entries are read from the user file again.</summary>
+    Private Shared Sub Restart()
+        Dim store As Type = GetType(nt.Tools.FileMetaData)
+        CType(Member(store, "Data"), Collections.IList).Clear()
+        store.GetFields(Flags).First(Function(x) x.Name.Contains("isInitialized")).SetValue(Nothing, False)
     End Sub
 
     <Fact>

@@ -139,6 +139,8 @@ Public Class FileMetaData
 
     Public Shared Sub Cleanup(ByVal delete As Boolean, ByRef cnt As Integer)
 
+        init()
+
         cnt = 0
         ' Walks backwards so RemoveAt does not skip the next entry.
         For i As Integer = Data.Count - 1 To 0 Step -1
