@@ -136,6 +136,63 @@ Public Class SystemToolsTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub FactoryResetRestartsTheProgramInPlaceWithTheDefaults()
+        ' The program as the README starts it, from the test's folder; its menu items show without
+        ' the "MI" prefix by a user setting, which the reset removes.
+        Dim dir As String = AppDomain.CurrentDomain.BaseDirectory
+        Directory.CreateDirectory(Path.Combine(dir, "User"))
+        File.WriteAllText(Path.Combine(dir, "User", "controls.xml"), "<configuration><MenuItem><Braille>_LABEL_</Braille></MenuItem></configuration>")
+        Dim psi As New Diagnostics.ProcessStartInfo("mono", "Notetaker.exe") With {.WorkingDirectory = dir, .UseShellExecute = False,
+            .RedirectStandardInput = True, .RedirectStandardOutput = True, .StandardOutputEncoding = System.Text.Encoding.UTF8}
+        psi.EnvironmentVariables("NT_DEVICE_DIR") = dir
+        Dim table As String = File.ReadAllText(Path.Combine(dir, "Braille", "europa.b2u"), System.Text.Encoding.Unicode)
+        Dim lines As New Concurrent.BlockingCollection(Of String)
+        Dim program As Diagnostics.Process = Diagnostics.Process.Start(psi)
+        Try
+            AddHandler program.OutputDataReceived, Sub(s, e)
+                                                       If e.Data IsNot Nothing AndAlso e.Data.StartsWith("braille: ") Then lines.Add(New String(e.Data.Substring(9).Select(Function(c) table(AscW(c) - &H2800)).ToArray()))
+                                                   End Sub
+            program.BeginOutputReadLine()
+            ' Sends the chord (Nothing: none) and reads the braille line until it shows the text; with
+            ' times > 1 the chord is sent again after each line that does not.
+            Dim key = Sub(chord As String, shown As String, times As Integer)
+                          Dim line As String = "", until As Date = Date.Now.AddSeconds(30)
+                          For i As Integer = 1 To times
+                              If chord IsNot Nothing Then program.StandardInput.WriteLine(chord)
+                              Do
+                                  Assert.True(Date.Now < until AndAlso lines.TryTake(line, 30000), "not shown after " & chord & ": " & shown)
+                              Loop Until line.StartsWith(shown) OrElse times > 1
+                              If line.StartsWith(shown) Then Return
+                          Next
+                          Assert.StartsWith(shown, line)
+                      End Sub
+            key(Nothing, "Editor", 1)
+            key("W3", "System", 12)
+            key("W5", "Update software", 1)
+            key("W3", "Reset to defaults", 4)
+            key("W5", "CHK( ) reset user-settings", 1)
+            key("W4", "CHK(c) reset user-settings", 1)
+            key("W3", "CB reset and restart", 6)
+            key("W5", "MI Editor", 1)
+            key("W3", "MI", 1)
+            ' One program runs: the one started, afresh, with no second one beside it.
+            Assert.False(program.HasExited)
+            Assert.DoesNotContain(program.Id.ToString, Directory.GetDirectories("/proc").Select(Function(p) ParentOf(p)))
+        Finally
+            program.Kill()
+        End Try
+    End Sub
+
+    ''' <summary>The parent's id of a process (/proc/<id>), "" for other folders and processes gone.</summary>
+    Private Shared Function ParentOf(ByVal proc As String) As String
+        Try
+            Return File.ReadAllText(proc & "/stat").Split(")"c).Last().Split(" "c)(2)
+        Catch ex As Exception
+            Return ""
+        End Try
+    End Function
+
     ''' <summary>Puts the program folder that an update set aside back in place.</summary>
     Private Shared Sub RestoreProgramFolder()
         Dim local As String = nt.Strings.Pathes.Local
