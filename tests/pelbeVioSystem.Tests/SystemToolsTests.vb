@@ -72,7 +72,8 @@ Public Class SystemToolsTests
         Dim su As Object = Member(GetType(SystemTools), "TheUpdate")
         MenuClick("Update software")
         Dim lb As ListBox = CType(Member(su, "LB_UpdateFiles"), ListBox)
-        lb.SelectedIndex = lb.Items.Cast(Of Object).ToList.FindIndex(Function(i) i.ToString = "fd " & Path.GetFileNameWithoutExtension(zip).Substring(13))
+        Dim prefix As String = If(zip.StartsWith(nt.Strings.Pathes.Stick), "st ", "fd ")
+        lb.SelectedIndex = lb.Items.Cast(Of Object).ToList.FindIndex(Function(i) i.ToString = prefix & Path.GetFileNameWithoutExtension(zip).Substring(13))
         Assert.True(lb.SelectedIndex >= 0)
         CType(Member(su, "BT_Open"), Button).PerformClick()
         Dim upd As clsUpdate = CType(Member(GetType(SystemUpdate), "frmUpdate"), clsUpdate)
@@ -103,6 +104,25 @@ Public Class SystemToolsTests
     End Sub
 
     <Fact>
+    Public Sub UpdateZipOnAStickIsListedBesideTheFlashdiskOneAndPrepared()
+        Dim fd As String = nt.Strings.Pathes.Flashdisk & "\vario_update_test_fd.zip"
+        Dim st As String = nt.Strings.Pathes.Stick & "\vario_update_test_st.zip"
+        Dim madeStick As Boolean = Not Directory.Exists(nt.Strings.Pathes.Stick)
+        MakeUpdateZip(fd, "CBF43926")
+        MakeUpdateZip(st, "CBF43926")
+        Try
+            Dim upd As clsUpdate = OpenAndPrepare(st)
+            Dim lb As ListBox = CType(Member(Member(GetType(SystemTools), "TheUpdate"), "LB_UpdateFiles"), ListBox)
+            Assert.Contains("fd test_fd", lb.Items.Cast(Of Object).Select(Function(i) i.ToString))
+            Assert.Equal(Text("status_readyForInstall"), CType(Member(upd, "TB_Status"), TextBox).Text)
+        Finally
+            File.Delete(fd)
+            File.Delete(st)
+            If madeStick Then Directory.Delete(nt.Strings.Pathes.Stick)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub PendingUpdateIsInstalledWhenLoadingFinishes()
         Dim embedded As String = nt.Strings.Pathes.Local & "\EmbeddedUpdate\APPS_UPGRADE\VarioUltra"
         Directory.CreateDirectory(embedded)
@@ -115,6 +135,63 @@ Public Class SystemToolsTests
             RestoreProgramFolder()
         End Try
     End Sub
+
+    <Fact>
+    Public Sub FactoryResetRestartsTheProgramInPlaceWithTheDefaults()
+        ' The program as the README starts it, from the test's folder; its menu items show without
+        ' the "MI" prefix by a user setting, which the reset removes.
+        Dim dir As String = AppDomain.CurrentDomain.BaseDirectory
+        Directory.CreateDirectory(Path.Combine(dir, "User"))
+        File.WriteAllText(Path.Combine(dir, "User", "controls.xml"), "<configuration><MenuItem><Braille>_LABEL_</Braille></MenuItem></configuration>")
+        Dim psi As New Diagnostics.ProcessStartInfo("mono", "Notetaker.exe") With {.WorkingDirectory = dir, .UseShellExecute = False,
+            .RedirectStandardInput = True, .RedirectStandardOutput = True, .StandardOutputEncoding = System.Text.Encoding.UTF8}
+        psi.EnvironmentVariables("NT_DEVICE_DIR") = dir
+        Dim table As String = File.ReadAllText(Path.Combine(dir, "Braille", "europa.b2u"), System.Text.Encoding.Unicode)
+        Dim lines As New Concurrent.BlockingCollection(Of String)
+        Dim program As Diagnostics.Process = Diagnostics.Process.Start(psi)
+        Try
+            AddHandler program.OutputDataReceived, Sub(s, e)
+                                                       If e.Data IsNot Nothing AndAlso e.Data.StartsWith("braille: ") Then lines.Add(New String(e.Data.Substring(9).Select(Function(c) table(AscW(c) - &H2800)).ToArray()))
+                                                   End Sub
+            program.BeginOutputReadLine()
+            ' Sends the chord (Nothing: none) and reads the braille line until it shows the text; with
+            ' times > 1 the chord is sent again after each line that does not.
+            Dim key = Sub(chord As String, shown As String, times As Integer)
+                          Dim line As String = "", until As Date = Date.Now.AddSeconds(30)
+                          For i As Integer = 1 To times
+                              If chord IsNot Nothing Then program.StandardInput.WriteLine(chord)
+                              Do
+                                  Assert.True(Date.Now < until AndAlso lines.TryTake(line, 30000), "not shown after " & chord & ": " & shown)
+                              Loop Until line.StartsWith(shown) OrElse times > 1
+                              If line.StartsWith(shown) Then Return
+                          Next
+                          Assert.StartsWith(shown, line)
+                      End Sub
+            key(Nothing, "Editor", 1)
+            key("W3", "System", 12)
+            key("W5", "Update software", 1)
+            key("W3", "Reset to defaults", 4)
+            key("W5", "CHK( ) reset user-settings", 1)
+            key("W4", "CHK(c) reset user-settings", 1)
+            key("W3", "CB reset and restart", 6)
+            key("W5", "MI Editor", 1)
+            key("W3", "MI", 1)
+            ' One program runs: the one started, afresh, with no second one beside it.
+            Assert.False(program.HasExited)
+            Assert.DoesNotContain(program.Id.ToString, Directory.GetDirectories("/proc").Select(Function(p) ParentOf(p)))
+        Finally
+            program.Kill()
+        End Try
+    End Sub
+
+    ''' <summary>The parent's id of a process (/proc/<id>), "" for other folders and processes gone.</summary>
+    Private Shared Function ParentOf(ByVal proc As String) As String
+        Try
+            Return File.ReadAllText(proc & "/stat").Split(")"c).Last().Split(" "c)(2)
+        Catch ex As Exception
+            Return ""
+        End Try
+    End Function
 
     ''' <summary>Puts the program folder that an update set aside back in place.</summary>
     Private Shared Sub RestoreProgramFolder()
@@ -142,8 +219,6 @@ Public Class SystemToolsTests
     <Fact>
     Public Sub CleanupListsOldBackupsAndTempAndRemovesTheTickedOnes()
         File.WriteAllText("\nk_test.old", New String("x"c, 3000))
-        Directory.CreateDirectory("\VarioUltra_test_old")
-        File.WriteAllText("\VarioUltra_test_old\a.txt", New String("x"c, 2048))
         Directory.CreateDirectory("\Temp\cleanuptest")
         Try
             Dim cl As Object = Member(GetType(SystemTools), "TheCleanup")
@@ -151,19 +226,73 @@ Public Class SystemToolsTests
             Assert.Contains("kB", CType(Member(cl, "TB_Info"), TextBox).Text)
             Assert.True(CType(Member(cl, "CB_Temp"), CheckBox).Enabled)
             ' Temp is left alone here: other parts' tests may be using it at the same time.
-            For Each cb As String In New String() {"CB_OsBackups", "CB_SoftwareBackups"}
-                Assert.True(CType(Member(cl, cb), CheckBox).Enabled)
-                Click(CType(Member(cl, cb), CheckBox))
-            Next
+            Assert.True(CType(Member(cl, "CB_OsBackups"), CheckBox).Enabled)
+            Click(CType(Member(cl, "CB_OsBackups"), CheckBox))
             CType(Member(cl, "BT_CleanupNow"), Button).PerformClick()
 
             Assert.False(File.Exists("\nk_test.old"))
-            Assert.False(Directory.Exists("\VarioUltra_test_old"))
             Assert.True(Directory.Exists("\Temp\cleanuptest"))
         Finally
             File.Delete("\nk_test.old")
             Directory.Delete("\Temp\cleanuptest")
         End Try
+    End Sub
+
+    <Fact>
+    Public Sub CleanupRemovesTheProgramFolderThatAnUpdateSetAside()
+        Dim zip As String = nt.Strings.Pathes.Flashdisk & "\vario_update_test_backup.zip"
+        MakeUpdateZip(zip, "CBF43926")
+        Try
+            CType(Member(OpenAndPrepare(zip), "BT_UpdateNow"), Button).PerformClick()
+            Dim backups As CheckBox = CleanupTicking("CB_SoftwareBackups")
+            Dim local As String = Path.GetFullPath(nt.Strings.Pathes.Local)
+            Assert.Empty(Directory.GetDirectories(Path.GetDirectoryName(local), Path.GetFileName(local) & "_*_old"))
+            MenuClick("Cleanup memory")
+            Assert.False(backups.Enabled)
+        Finally
+            File.Delete(zip)
+            RestoreProgramFolder()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub CleanupRemovesTheMetadataOfADeletedFileAfterARestart()
+        Dim f As String = Path.Combine(Path.GetTempPath(), "pelbeVioSystem.Tests", "gone.txt")
+        File.WriteAllText(f, "abc")
+        nt.Tools.FileMetaData.SetData(New nt.Tools.FileMetaData.clsObjData(f) With {.cursor = 2})
+        Pump()
+        File.Delete(f)
+        Restart()
+        CleanupTicking("CB_MetadataUnavailable")
+        Pump()
+        Restart()
+        Assert.Null(nt.Tools.FileMetaData.GetData(f))
+    End Sub
+
+    ''' <summary>Opens Cleanup memory, ticks the box (which must be enabled) and cleans up; returns the box.</summary>
+    Private Shared Function CleanupTicking(ByVal box As String) As CheckBox
+        Dim cl As Object = Member(GetType(SystemTools), "TheCleanup")
+        Dim cb As CheckBox = CType(Member(cl, box), CheckBox)
+        MenuClick("Cleanup memory")
+        Assert.True(cb.Enabled)
+        Click(cb)
+        CType(Member(cl, "BT_CleanupNow"), Button).PerformClick()
+        Return cb
+    End Function
+
+    ''' <summary>Lets the timers run: FileMetaData.xml is written on one.</summary>
+    Private Shared Sub Pump()
+        For i As Integer = 1 To 20
+            Application.DoEvents()
+            Threading.Thread.Sleep(10)
+        Next
+    End Sub
+
+    ''' <summary>A restart as FileMetaData sees it: its entries are read from the user file again.</summary>
+    Private Shared Sub Restart()
+        Dim store As Type = GetType(nt.Tools.FileMetaData)
+        CType(Member(store, "Data"), Collections.IList).Clear()
+        store.GetFields(Flags).First(Function(x) x.Name.Contains("isInitialized")).SetValue(Nothing, False)
     End Sub
 
     <Fact>
