@@ -443,9 +443,11 @@ Public Class MenuTests
                                                  If k = "item" Then item.PerformClick() : Pump(300) Else Keys(k)
                                                  active.Add(nt.FormReader.ActiveForm.pF)
                                              Next
-                                             app.Close()
-                                             nt.Globals.ProntoMenu.Hide()
                                          End Sub)
+        UI(Sub()
+               app.Close()   ' after the lines are read: what shows then is another test's
+               nt.Globals.ProntoMenu.Hide()
+           End Sub)
         Assert.Equal(New Windows.Forms.Form() {nt.Globals.ProntoMenu, app, nt.Globals.ProntoMenu}, active)
         Assert.StartsWith("MI", l.Last())
     End Sub
