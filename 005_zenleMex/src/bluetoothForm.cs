@@ -317,6 +317,10 @@ namespace zenleMex
                 {
                     VarioLib.Bluetooth.DiscoverDevices();
                 }
+                else
+                {
+                    isDescoverDevicesRunning = false;
+                }
             }, null,
             
             delegate

@@ -95,6 +95,13 @@ namespace zenleMex.Tests
             Assert.Equal(0, Devices.Items.Count);
             Click(onOff);
             WaitFor(() => Bluetooth.State == Bluetooth.BT_STATE.BT_STATE_UP && onOff.Enabled);
+
+            // The radio goes down before the status box starts the scan: the scan is given up, not awaited.
+            Press(form, "btRefresh");
+            Bluetooth.Off();
+            WaitFor(() => !(bool)Get(form, "isDescoverDevicesRunning") && !onOff.Checked);
+            Click(onOff);
+            WaitFor(() => Bluetooth.State == Bluetooth.BT_STATE.BT_STATE_UP && onOff.Enabled);
         }
 
         [Fact]
