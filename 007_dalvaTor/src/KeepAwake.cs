@@ -33,6 +33,7 @@ namespace dalvaTor
         {
             if ((Count == 0) && (KeepAwakeThread == null))
             {
+                DoneEvent.Reset();
                 KeepAwakeThread = new Thread(new ThreadStart(Run));
                 KeepAwakeThread.Start();
             }

@@ -31,6 +31,14 @@ namespace dalvaTor.Tests
             Counter = 5;
             Thread.Sleep(3500);
             Assert.Equal(5, Counter);
+
+            // A surplus Off, with no thread left to take its signal, must not stop the next On.
+            keepAwake.Off();
+            keepAwake.On();
+            Counter = 5;
+            Thread.Sleep(3500);
+            Assert.True(Counter > 5);
+            keepAwake.Off();
         }
     }
 }
