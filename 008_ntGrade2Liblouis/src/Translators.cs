@@ -651,7 +651,7 @@ namespace ntGrade2_Liblouis
 
 			public BrailleString Decontract_bo(string BrailleText, BrailleCultureID ID) 
 			{
-				int len = Math.Max(BrailleText.Length * 3, 40);
+				int len = Math.Max(BrailleText.Length * 10, 40);
 				StringBuilder outputText = new StringBuilder(len);
 				if (BrailleTable_B2U != null) 
 				{
@@ -743,7 +743,7 @@ namespace ntGrade2_Liblouis
 				BrailleString outStr = null;
 				int BraillleTextLength = BrailleText.Length;
 				bool performForAsciiBraille = false;
-				int len = BraillleTextLength * 3;
+				int len = BraillleTextLength * 10;
 				if (len < 40)
 					len = 40;
 				StringBuilder strOut = new StringBuilder(len);
@@ -849,7 +849,7 @@ namespace ntGrade2_Liblouis
 					{
 						return;
 					}
-					foreach (XmlElement el in root.ChildNodes) 
+					foreach (XmlElement el in root.SelectNodes("*")) 
 					{
 						if (el.Name == "Liblouis" && el.GetAttribute("enabled") == "true") 
 						{

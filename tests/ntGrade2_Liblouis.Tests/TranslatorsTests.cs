@@ -31,6 +31,10 @@ namespace ntGrade2_Liblouis.Tests
             BrailleString print = g2.Decontract(braille.content);
             Assert.Equal(Print, print.content);
             Assert.Equal(enContext.print, print.Context);
+
+            // A dozen wordsign cells back-translate to far more than three times their length.
+            string words = string.Join(" ", Enumerable.Repeat("knowledge", 12));
+            Assert.Equal(words, g2.Decontract(g2.Contract(words, true).content).content);
         }
 
         [Fact]
@@ -47,6 +51,11 @@ namespace ntGrade2_Liblouis.Tests
             BrailleString print = g2.DecontractWithIndexes(braille.content, g2.BrlCuID, ref outPos, ref inPos, ref cursor, ref typeform, 0);
             Assert.Equal(Print, print.content);
             Assert.Equal(4, cursor);
+
+            string words = string.Join(" ", Enumerable.Repeat("knowledge", 12));
+            braille = g2.ContractWithIndexes(words, true, ref outPos, ref inPos, ref cursor, null, 0);
+            print = g2.DecontractWithIndexes(braille.content, g2.BrlCuID, ref outPos, ref inPos, ref cursor, ref typeform, 0);
+            Assert.Equal(words, print.content);
         }
     }
 }
