@@ -90,7 +90,7 @@ Public Class ValdeRoTests
         Application.DoEvents()
     End Sub
 
-    ' ---------------------------------------------------------------- alarms (issue 12)
+    ' ---------------------------------------------------------------- alarms
 
     Private Shared Function Edit(ByVal index As Integer) As valdeRo.AlarmEdit
         Member(Alarms, "ShowEditWindow", index)
@@ -163,7 +163,7 @@ Public Class ValdeRoTests
         Member(Alarms, "set_alarmtimes", nt.DateTime.GetLocalTime)
     End Sub
 
-    ' ---------------------------------------------------------------- file manager (issue 13)
+    ' ---------------------------------------------------------------- file manager
 
     <Fact>
     Public Sub FoldersAreBrowsedMadeRenamedAndDeleted()
@@ -383,7 +383,7 @@ Public Class ValdeRoTests
         FM.Hide()
     End Sub
 
-    ' ---------------------------------------------------------------- file manager (issue 22)
+    ' ---------------------------------------------------------------- file manager: paste, bookmark toggle, focus after a dialog
 
     <Fact>
     Public Sub APasteAsksOnceForEachExistingItemAndStaysInItsFolder()
