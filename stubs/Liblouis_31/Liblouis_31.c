@@ -43,8 +43,8 @@ static void to_utf8(const widechar *w, int len, char *out, int max)
 	out[n] = 0;
 }
 
-/* direction 0 = forward, 1 = back; typeform of NULL means none */
-static int call(int back, const char *table, const char *inbuf, char *outbuf, int outlen,
+/* back 0 = forward (lou_translate), 1 = back (lou_backTranslate); typeform of NULL means none */
+static int translate(int back, const char *table, const char *inbuf, char *outbuf, int outlen,
 		unsigned char *typeform, int formtypePara, int *outputPos, int *inputPos, int *cursorPos,
 		int mode)
 {
@@ -75,23 +75,23 @@ static int call(int back, const char *table, const char *inbuf, char *outbuf, in
 int CoreTranslateStringWithParams(const char *table, const char *inbuf, char *outbuf, int outlen,
 		int formtypePara, int modePara)
 {
-	return call(0, table, inbuf, outbuf, outlen, NULL, formtypePara, NULL, NULL, NULL, modePara);
+	return translate(0, table, inbuf, outbuf, outlen, NULL, formtypePara, NULL, NULL, NULL, modePara);
 }
 
 int CoreBackTranslateStringWithParams(const char *table, const char *inbuf, char *outbuf, int outlen,
 		int formtypePara, int modePara)
 {
-	return call(1, table, inbuf, outbuf, outlen, NULL, formtypePara, NULL, NULL, NULL, modePara);
+	return translate(1, table, inbuf, outbuf, outlen, NULL, formtypePara, NULL, NULL, NULL, modePara);
 }
 
 int CoreForwardTranslate(const char *table, const char *inbuf, char *outbuf, int outlen,
 		unsigned char *typeform, int *outputPos, int *inputPos, int *cursorPos, int mode)
 {
-	return call(0, table, inbuf, outbuf, outlen, typeform, 0, outputPos, inputPos, cursorPos, mode);
+	return translate(0, table, inbuf, outbuf, outlen, typeform, 0, outputPos, inputPos, cursorPos, mode);
 }
 
 int CoreBackTranslate(const char *table, const char *inbuf, char *outbuf, int outlen,
 		unsigned char *typeform, int *outputPos, int *inputPos, int *cursorPos, int mode)
 {
-	return call(1, table, inbuf, outbuf, outlen, typeform, 0, outputPos, inputPos, cursorPos, mode);
+	return translate(1, table, inbuf, outbuf, outlen, typeform, 0, outputPos, inputPos, cursorPos, mode);
 }
