@@ -131,7 +131,7 @@ Public Class KeyboardTests
         Return n
     End Function
 
-    Private Shared Function Now() As Long
+    Private Shared Function TimeStamp() As Long
         Return Environment.TickCount And Integer.MaxValue
     End Function
 
@@ -158,9 +158,9 @@ Public Class KeyboardTests
         nt.Keyboard.settings.AutoRepeatDelay = 300
         Try
             Dim n As Integer = Received(nt.NT_keys.joy_down, Sub()
-                                                                nt.Keyboard.pronto_keys_OnJoystick(4, Now())
+                                                                nt.Keyboard.pronto_keys_OnJoystick(4, TimeStamp())
                                                                 Pump(1100)
-                                                                nt.Keyboard.pronto_keys_OnJoystick(0, Now())
+                                                                nt.Keyboard.pronto_keys_OnJoystick(0, TimeStamp())
                                                                 Pump(300)
                                                             End Sub)
             Assert.True(n >= 3, n.ToString)
@@ -185,14 +185,14 @@ Public Class KeyboardTests
         nt.IOProfiles.IOProfileSettings.List(0) = New nt.IOProfiles.IOProfileSettings(1) With {.G0Warning = Not g0}
         f.Show()
         Try
-            nt.Keyboard.pronto_keys_OnInputChanged(1, Now())  ' S1 held on the device (a key is down, then which), F1 on the PC: profile 1
-            nt.Keyboard.pronto_keys_OnSysKey(1, Now())
+            nt.Keyboard.pronto_keys_OnInputChanged(1, TimeStamp())  ' S1 held on the device (a key is down, then which), F1 on the PC: profile 1
+            nt.Keyboard.pronto_keys_OnSysKey(1, TimeStamp())
             Pump(200)
             Try
                 PcKey(f, Windows.Forms.Keys.F1)
             Finally
-                nt.Keyboard.pronto_keys_OnSysKey(0, Now())
-                nt.Keyboard.pronto_keys_OnInputChanged(0, Now())
+                nt.Keyboard.pronto_keys_OnSysKey(0, TimeStamp())
+                nt.Keyboard.pronto_keys_OnInputChanged(0, TimeStamp())
                 Pump(200)
             End Try
             Assert.Equal(Not g0, nt.DefaultBrailleCodes.settings.G0Warning)

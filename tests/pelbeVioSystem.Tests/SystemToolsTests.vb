@@ -13,8 +13,8 @@ Public Class SystemToolsTests
             File.Copy(f, Path.Combine(local, "Braille", Path.GetFileName(f)), True)
         Next
         Environment.SetEnvironmentVariable("NT_DEVICE_DIR", local)
-        For Each started As String In New String() {"nt.Config", "nt.Braille"}
-            GetType(nt.AppManager).Assembly.GetType(started).GetMethod("init", Flags, Nothing, Type.EmptyTypes, Nothing).Invoke(Nothing, Nothing)
+        For Each typeName As String In New String() {"nt.Config", "nt.Braille"}
+            GetType(nt.AppManager).Assembly.GetType(typeName).GetMethod("init", Flags, Nothing, Type.EmptyTypes, Nothing).Invoke(Nothing, Nothing)
         Next
         pelbeVioSystem.Loader.load()
     End Sub

@@ -23,8 +23,8 @@ namespace zenleMex.Tests
             string devices = Path.Combine(Path.GetTempPath(), "zenleMex.Tests.devices");
             File.WriteAllLines(devices, new[] { "Phone 00:11:22:33:44:01", "Headset 00:11:22:33:44:02", "Keyboard 00:11:22:33:44:03" });
             Environment.SetEnvironmentVariable("NT_BT_DEVICES", devices);
-            foreach (string started in new[] { "nt.Config", "nt.Braille" })
-                typeof(nt.AppManager).Assembly.GetType(started).GetMethod("init", Flags, null, Type.EmptyTypes, null).Invoke(null, null);
+            foreach (string typeName in new[] { "nt.Config", "nt.Braille" })
+                typeof(nt.AppManager).Assembly.GetType(typeName).GetMethod("init", Flags, null, Type.EmptyTypes, null).Invoke(null, null);
             Loader.load();
             form = Loader.getBtAppForm();
         }
