@@ -3,7 +3,7 @@ Imports System.Reflection
 Imports System.Windows.Forms
 
 ''' <summary>
-''' The editor's jobs, driven through its menu items, dialogs and the keys of its text.
+''' What the editor does, driven through its menu items, dialogs and the keys of its text.
 ''' </summary>
 Public Class EditorTests
     Private Shared ReadOnly ed As nt.Editor

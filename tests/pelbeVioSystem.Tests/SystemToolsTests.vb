@@ -1,5 +1,5 @@
 ''' <summary>
-''' The three jobs of the System menu, run through the forms that pelbeVioSystem.Loader.load creates.
+''' The three tools of the System menu, run through the forms that pelbeVioSystem.Loader.load creates.
 ''' The device paths (\Flashdisk, \Temp, the root) are those of the program (MONO_IOMAP maps them).
 ''' </summary>
 Public Class SystemToolsTests

@@ -1,6 +1,6 @@
 ''' <summary>
-''' The jobs of the alarm clock and the file manager, run through the forms valdeRo.Loader.load
-''' creates. Folders are made under the system's temp folder; the FTP job talks to the vsftpd
+''' What the alarm clock and the file manager do, run through the forms valdeRo.Loader.load
+''' creates. Folders are made under the system's temp folder; the FTP test talks to the vsftpd
 ''' server that FtpServer starts on this machine (host from the setting VALDERO_FTP_HOST).
 ''' </summary>
 Public Class ValdeRoTests
