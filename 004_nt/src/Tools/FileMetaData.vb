@@ -192,12 +192,12 @@ Public Class FileMetaData
 
         Dim i As Integer = 0
         While True
-            Dim EourDataIntern As New clsObjDataIntern
-            FormReader.ReadUserData(EourDataIntern, metafile, sectionName(i))
-            If (EourDataIntern.Fullname = "") Then Exit While
-            Dim EourData As clsObjData = EourDataIntern.clone(EourDataIntern.Fullname)
-            Data.Add(EourData)
-            EourDataIntern = Nothing
+            Dim fileDataIntern As New clsObjDataIntern
+            FormReader.ReadUserData(fileDataIntern, metafile, sectionName(i))
+            If (fileDataIntern.Fullname = "") Then Exit While
+            Dim fileData As clsObjData = fileDataIntern.clone(fileDataIntern.Fullname)
+            Data.Add(fileData)
+            fileDataIntern = Nothing
             i += 1
         End While
 
