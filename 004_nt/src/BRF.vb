@@ -47,7 +47,7 @@ Friend Class BRF
     End Function
 
 #Region " Conversion "
-    Private Shared ReadOnly Ascii As Encoding = Encoding.GetEncoding(28591)
+    Private Shared ReadOnly Latin1 As Encoding = Encoding.GetEncoding(28591)
 
     ''' <summary>
     ''' Reads the BRF file src into tmp as Unicode braille text, after stripping page numbers, page
@@ -58,7 +58,7 @@ Friend Class BRF
         If tr Is Nothing Then Return False
         prm = BrailleCoding.BrailleServices.DefaultBRFparameters
         Try
-            Dim s As String = File.ReadAllText(src, Ascii).Replace(vbCrLf, vbCr).Replace(vbLf, vbCr)
+            Dim s As String = File.ReadAllText(src, Latin1).Replace(vbCrLf, vbCr).Replace(vbLf, vbCr)
             Dim pages() As String = s.Split(ChrW(12))
             If prm.stripPageNumbers Then
                 Dim num As New Regex(" {" & Math.Max(prm.minSpacesBeforePageNumber, 1) & ",}#[a-jA-J0-9]+ *$")
@@ -91,7 +91,7 @@ Friend Class BRF
             Dim s As String = File.ReadAllText(srcU).Replace(vbCrLf, vbCr).Replace(vbLf, vbCr)
             If Not tr Is Nothing Then s = tr.UnicodeBrailleToAsciiBraille(s, prm)
             If prm.formatOnSave Then s = Format(s, prm)
-            File.WriteAllText(dst, s.Replace(vbCr, vbCrLf), Ascii)
+            File.WriteAllText(dst, s.Replace(vbCr, vbCrLf), Latin1)
         Catch ex As Exception
             Return False
         End Try
