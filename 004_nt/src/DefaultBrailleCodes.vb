@@ -46,8 +46,8 @@ Friend Class DefaultBrailleCodes
         Dim lang As String = Config.CultureInfo.TwoLetterISOLanguageName
         For Each p As KeyValuePair(Of ListBox, BrailleCoding.BrailleCodeDefaults) In Pairs()
             p.Key.Items.Clear()
-            For Each ci As BrailleCoding.BrailleCodeObject In BrailleCoding.BrailleServices.AllBrailleCodes
-                If ci(p.Value.SuitabilityType) AndAlso (ci.IsInvariantCulture OrElse ci.TwoLetterISOLanguageName = lang) Then p.Key.Items.Add(ci)
+            For Each code As BrailleCoding.BrailleCodeObject In BrailleCoding.BrailleServices.AllBrailleCodes
+                If code(p.Value.SuitabilityType) AndAlso (code.IsInvariantCulture OrElse code.TwoLetterISOLanguageName = lang) Then p.Key.Items.Add(code)
             Next
             Dim current As BrailleCoding.BrailleCodeObject = p.Value.FindSuitableCode(lang)
             If Not current Is Nothing AndAlso p.Key.Items.Contains(current) Then
