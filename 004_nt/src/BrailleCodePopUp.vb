@@ -30,7 +30,7 @@ Public Class BrailleCodePopUp
         MyInstance.ctl = c
         c.SetupBrailleCodePopup(MyInstance.LB_Codes, MyInstance.CB_Always, MyInstance.BT_Correct)
         MyInstance.FormReader.SetInitialFocus(MyInstance.LB_Codes)
-        CType(MyInstance, Form).Show()
+        MyInstance.Show()
     End Sub
 
     Private Sub Done()

@@ -61,7 +61,7 @@ Partial Public Class Keyboard
                     Keys.F9, Keys.F10, Keys.F11, Keys.F12
 
                     r.Append("'")
-                    r.Append(If(KeyCode = Keys.Enter, "return", CType(KeyCode, Keys).ToString.ToLower))
+                    r.Append(If(KeyCode = Keys.Enter, "return", KeyCode.ToString.ToLower))
                     r.Append("'")
                 Case Else
                     If Character <> Nothing Then
