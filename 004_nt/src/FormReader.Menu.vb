@@ -38,6 +38,12 @@ Partial Public Class FormReader
             Return Strings.Pathes.Help & "\" & link
         End Function
 
+        ''' <summary>The accelerator as the braille line shows it, or "" while the setting hides it.</summary>
+        Friend Function AccelText() As String
+            If AccChar = Nothing OrElse Not Accelerators.settings.ShowAcceleratorsInBraille Then Return ""
+            Return Strings.General.Brl_AccelPrefix & AccChar & Strings.General.Brl_AccelPostfix
+        End Function
+
         Friend Function ShortcutText(ByVal brl As Boolean, ByVal qwert As Boolean) As String
             Dim l As New List(Of String)
             For Each s As String In shortcut.Split(","c)
@@ -273,8 +279,7 @@ Partial Public Class FormReader
         Dim index As String = (mi.Index + 1).ToString, count As String = If(p Is Nothing, "1", p.MenuItems.Count.ToString)
         Dim s As MenuPresentation.MenuPresentation_Settings = MenuPresentation.settings
         Dim sc As String = ld.ShortcutText(s.ShowScBraille OrElse s.ShowScDevice, s.ShowScQwert)
-        Dim acc As String = ""
-        If ld.AccChar <> Nothing AndAlso Accelerators.settings.ShowAcceleratorsInBraille Then acc = Strings.General.Brl_AccelPrefix & ld.AccChar & Strings.General.Brl_AccelPostfix
+        Dim acc As String = ld.AccelText()
         Dim label As String = ld.braille, content As String = ""
         Dim cc As New clsControl(Me, pF)
         cc.LocData = ld

@@ -131,8 +131,7 @@ Partial Public Class FormReader
             Dim content As String = Me.Content(cursor)
             Dim label As String = LocData.braille
             FR.RaiseBrailleOut(Me, content, label)
-            Dim acc As String = ""
-            If LocData.AccChar <> Nothing AndAlso Accelerators.settings.ShowAcceleratorsInBraille Then acc = Strings.General.Brl_AccelPrefix & LocData.AccChar & Strings.General.Brl_AccelPostfix
+            Dim acc As String = LocData.AccelText()
             Dim index As String = "", count As String = ""
             If TypeOf C Is ListBox Then
                 index = (CType(C, ListBox).SelectedIndex + 1).ToString
