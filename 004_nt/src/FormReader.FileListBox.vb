@@ -470,10 +470,10 @@ Partial Public Class FormReader
             Dim p As String = BookmarkPath, n As String = BookmarkName
             SetBookmark()
             If p = "" Then Exit Sub
-            Dim here As String() = {BookmarkPath, BookmarkName}
+            Dim hereP As String = BookmarkPath, hereN As String = BookmarkName
             BookmarkPath = p : BookmarkName = n
             JumpBookmark()
-            BookmarkPath = here(0) : BookmarkName = here(1)
+            BookmarkPath = hereP : BookmarkName = hereN
         End Sub
 #End Region
 
