@@ -181,7 +181,7 @@ Public Class AlarmEdit
       Return 4
     End If
 
-    Dim newsoundvolume As Integer
+    Dim newsoundvolume As Integer = AlarmData.SoundVolume
 
     ' now we can write the new values from the edit-lines to AlarmData
     With AlarmData
@@ -333,6 +333,7 @@ Public Class AlarmEdit
       Dim filename As String = Path.GetFileName(TB_SoundFile.Text)
       SelectItem(.FileList, filename)
 
+      RemoveHandler .FileList.SelectedIndexChanged, AddressOf On_FileListSelectionChanged
       AddHandler .FileList.SelectedIndexChanged, AddressOf On_FileListSelectionChanged
 
       .Show()

@@ -100,6 +100,7 @@ Public Class ValdeRoTests
     <Fact>
     Public Sub AnAlarmIsEditedSavedAndReadAgain()
         Dim at As Date = nt.DateTime.GetLocalTime.AddMinutes(2)
+        CType(Member(Alarms, "AlarmData"), valdeRo.clsAlarmData())(0).SoundVolume = 5
         Dim ed As valdeRo.AlarmEdit = Edit(0)
         Ctl(ed, "TB_Name").Text = "Wake up"
         Ctl(ed, "TB_Time").Text = nt.DateTime.Time2HMStr(at)
@@ -120,6 +121,7 @@ Public Class ValdeRoTests
         Assert.Equal("Wake up", a.Name)
         Assert.Equal(nt.DateTime.Time2HMStr(at), nt.DateTime.Time2HMStr(CDate(Member(a, "mytime"))))
         Assert.True(a.Active AndAlso a.SoundOn AndAlso a.VibrationOn)
+        Assert.Equal(5, a.SoundVolume)                          ' the edit has no volume field and keeps it
         again.Dispose()
     End Sub
 
