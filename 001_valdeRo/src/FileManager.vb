@@ -879,14 +879,15 @@ Public Class FileManager
     End Sub
 
     ''' <summary>
-    ''' Plain prefix test against the target path, which ends with a separator. Pasting folder \X\A
+    ''' Prefix test of the folder path plus a separator against the target path, which ends with a
+    ''' separator. Pasting folder \X\A
     ''' into \X\A\ or \X\A\Sub\ is refused, while pasting it into \X\ is allowed. Virtual items and
     ''' files are not checked.
     ''' </summary>
     Private Function CutCopyList_IsPathInsideFolder(ByVal path As String) As Boolean
         For Each fp As clsFileProps In CutCopyList
             If fp.isVirtualItem Or (Not fp.isFolder) Then Continue For
-            If path.StartsWith(fp.di.FullName) Then
+            If path.StartsWith(fp.di.FullName.TrimEnd(IO.Path.DirectorySeparatorChar) & IO.Path.DirectorySeparatorChar) Then
                 Return True
             End If
         Next
@@ -1328,7 +1329,7 @@ Public Class FileManager
                             End Select
                     End Select
                 Catch ex As Exception
-
+                    errStatus = True
                 End Try
             End If
         Else
@@ -1605,6 +1606,7 @@ Public Class FileManager
     Private Sub AppManager_On_RequestSuspend(ByRef deny As Boolean) Handles AppManager.On_RequestSuspend
         'consider other apps like background prozesses, if application is needed
         If Zip.Busy Then
+            deny = True
             MsgBox.ShowMessage(str.Msg_ZipIsBusy, MsgBox.enMessageType.error)
         End If
     End Sub

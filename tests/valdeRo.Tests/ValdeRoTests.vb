@@ -405,6 +405,11 @@ Public Class ValdeRoTests
         Assert.Equal("i", File.ReadAllText(dst & "\inner\i.txt"))
         Assert.Equal("new", File.ReadAllText(dst & "\a.txt"))
         Assert.Equal({"inner", "a.txt", "b.txt"}, Names())
+        Dim root As String = NewFolder()
+        Directory.CreateDirectory(root & "\d") : Directory.CreateDirectory(root & "\d2")   ' d2's name begins with d's
+        Browse(root, "d") : Member(FM, "DoCopy")
+        Browse(root & "\d2") : Member(FM, "DoPaste")
+        Assert.Equal({"d"}, Names())
         FM.Hide()
     End Sub
 
