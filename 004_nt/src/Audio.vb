@@ -165,6 +165,7 @@ Public Class Audio
             ' A start-up busy beep can only be stopped by a call that passes IsStartUp = True.
             ' Ordinary stops leave it running.
             If Not BusyBeep_IsStartup OrElse IsStartUp Then
+                If Not BusyBeep_IsStartup Then nt.Braille.Busy.stop()
                 BusyBeep_running = False
             End If
         End If
