@@ -60,7 +60,7 @@ Public Class Braille
             Dim maxpos As Integer = simple_text.Length
             ' Read-only text keeps the cursor on the last character. Editable text lets it stand
             ' one past the end.
-            If Read_Only Then maxpos -= 1
+            If Read_Only AndAlso maxpos > 0 Then maxpos -= 1
             ' Right after a window jump the cursor is put at the first cell of the next window,
             ' and GetNewStartPos then aligns that cell to the left edge.
             brl_cursor = StartPos(BrlDev.BrlDevNum) + BrlDev.CellCnt
@@ -450,13 +450,17 @@ Public Class Braille
             End While
             ' The calculated map is also written to a relative file name, which resolves against
             ' the process's current directory.
-            Dim sw As New StreamWriter("calculated.b2u", False, System.Text.Encoding.Unicode)
-            c = 0
-            While c < 256
-                sw.Write(b2uMap(c))
-                c += 1
-            End While
-            sw.Close()
+            Try
+                Dim sw As New StreamWriter("calculated.b2u", False, System.Text.Encoding.Unicode)
+                c = 0
+                While c < 256
+                    sw.Write(b2uMap(c))
+                    c += 1
+                End While
+                sw.Close()
+            Catch ex As IOException
+            Catch ex As UnauthorizedAccessException
+            End Try
         End Sub
 
         Private Shared currentTableU2B As String
@@ -1014,6 +1018,7 @@ Public Class Braille
                 ' Dont't finalize in classes with native resources;
                 ' this can lead to program hangs (Interop errors)
                 Try
+                    BlinkTimer.Enabled = False
                     If Not brl Is Nothing Then
                         brl.Dispose()
                         brl = Nothing
