@@ -139,6 +139,7 @@ Namespace BrailleCoding
                 & "<Width>8-dot</Width>", _
                 BrlCuID)
             If Not retVal Is Nothing Then
+                retVal.BrlCuID = BrlCuID
                 BrailleServices.AllBrailleCodes.Add(retVal)
                 BrailleServices.AllBrailleCodes.Sort()
                 BrailleServices.LanguageList.Add(retVal.TwoLetterISOLanguageName, retVal.MajorLanguageName)
