@@ -463,7 +463,7 @@ Public Class BrailleDisplayMode
 
         Dim addr_str As String = ""
         Try
-            Dim fs As FileStream = File.Open(ID_BDMAP, FileMode.Open)
+            Using fs As FileStream = File.Open(ID_BDMAP, FileMode.Open)
             Dim reader As XmlTextReader = New XmlTextReader(fs)
             ' With no resolver, DTDs and external entities referenced by the file are not fetched.
             reader.XmlResolver = Nothing
@@ -496,6 +496,7 @@ Public Class BrailleDisplayMode
             End While
             reader.Close()
             fs.Close()
+            End Using
         Catch ex As Exception
 
         End Try
@@ -504,7 +505,7 @@ Public Class BrailleDisplayMode
 
         Dim name As String = ""
         Try
-            Dim fs As FileStream = File.Open(ID_BT, FileMode.Open)
+            Using fs As FileStream = File.Open(ID_BT, FileMode.Open)
             Dim reader As XmlTextReader = New XmlTextReader(fs)
             reader.XmlResolver = Nothing
             Dim set_region_as_found As Boolean = False
@@ -533,6 +534,7 @@ Public Class BrailleDisplayMode
             End While
             reader.Close()
             fs.Close()
+            End Using
         Catch ex As Exception
         End Try
         Return name
@@ -801,7 +803,7 @@ Public Class BrailleDisplayMode
 
                 dict = New Dictionary(Of Char, String)
                 ' Table files are read as UTF-16 (Encoding.Unicode).
-                Dim r As New StreamReader(filename, System.Text.Encoding.Unicode)
+                Using r As New StreamReader(filename, System.Text.Encoding.Unicode)
                 Dim c As Char
                 While r.EndOfStream = False
                     Dim hex As String = r.ReadLine()
@@ -818,6 +820,7 @@ Public Class BrailleDisplayMode
                     End Select
                 End While
                 r.Close()
+                End Using
                 Dim ph As String = "p"
                 ' A U+FFFD entry, if the table has one, supplies the keystrokes for characters
                 ' without their own entry. Otherwise "p" is used.
