@@ -135,6 +135,7 @@ Public Class TextBox
     End Sub
     Friend Sub MasterSwitchComputerBrailleChanged()
         ' Reassigning the last assigned text redoes the conversion under the new setting.
+        Me.originalText = Nothing
         Me.Text = Me.origText
         Me.CultureReset()
     End Sub
