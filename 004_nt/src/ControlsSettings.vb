@@ -233,7 +233,7 @@ Friend Class ControlsSettings
 
         FLB_Folder_Settings = New Presentation("FileListBox_Folder", "_CONTENT_,_SIZE_,_DATE_,_PATH_,_LABEL_,_ACCELERATOR_,_ELEMENTINDEX_,_ELEMENTCOUNT_,_ELEMENTTYPE_", "_CONTENT_")
         If Config.UI_Style = Config.enUI_Style.screenreader Then
-            tmpStr = Strings.FilelistboxControl.BrlID_filelist + s1 + "_ELEMENTTYPE_" + s1 + Strings.FilelistboxControl.BrlID_folder + s1 + "_CONTENT_ " + s1 + "_DATE_ " + s1 + "<_LABEL_> " + s1 + "_ACCELERATOR_"
+            tmpStr = Strings.FilelistboxControl.BrlID_filelist + s1 + "_ELEMENTTYPE_ " + s1 + Strings.FilelistboxControl.BrlID_folder + s1 + "_CONTENT_ " + s1 + "_DATE_ " + s1 + "<_LABEL_> " + s1 + "_ACCELERATOR_"
             FLB_Folder_Settings.Localize(tmpStr, tmpStr)
         Else
             ' Folders have no _SIZE_ item; "(folder)" is literal text in place of it.
