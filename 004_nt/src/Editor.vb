@@ -1657,13 +1657,13 @@ Partial Public Class Editor
         save_ret = SaveFile(data, False)
 
         If save_ret = 0 Then
+            FParam.forceSaveAs = False
             ' FileSaveOrNew set this flag when Save As was started by closing.
             If FParam.closeAfterSaveAs Then
                 DoFileClose()
             Else
                 TB.ShowText()
             End If
-            FParam.forceSaveAs = False
 
         ElseIf save_ret = 1 Then
             SaveAsData = data

@@ -161,6 +161,16 @@ Public Class EditorTests
         Answer(True)
         Assert.Equal("xone", File.ReadAllText(f))
         Assert.NotEqual(f, Front)
+        Dim keep As String = Path.Combine(dir, "keep.txt"), other As String = Path.Combine(dir, "other.txt")
+        File.WriteAllText(keep, "") : File.WriteAllText(other, "")
+        Open(keep) : ed.ChangeFileType(New nt.clsEditorFileType(nt.enEditorFileType.RTF))   ' as after decontracting a braille file
+        Open(other) : ed.ChangeFileType(New nt.clsEditorFileType(nt.enEditorFileType.RTF)) : Type("y")
+        ed.MI_FileClose.PerformClick()
+        Answer(True)
+        Dlg(Of nt.FileSaveOrNew)().BT_OK.PerformClick()            ' Save As, then the close
+        Assert.Equal(Path.Combine(dir, "keep.rtf"), Front)
+        ed.MI_FileSave.PerformClick()
+        Dlg(Of nt.FileSaveOrNew)().BT_Cancel.PerformClick()        ' keep.rtf still goes through Save As
     End Sub
 
     <Fact>
