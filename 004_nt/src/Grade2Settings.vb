@@ -58,6 +58,7 @@ Friend Class Grade2Settings
             ' If the stored translator cannot be selected, the first entry is used instead.
             Try
                 LB_Translator.SelectedItem = clsGrade2Translator.ActualTranslator
+                If LB_Translator.SelectedIndex = -1 Then LB_Translator.SelectedIndex = 0
             Catch ex As Exception
                 LB_Translator.SelectedIndex = 0
             End Try
@@ -105,7 +106,7 @@ Friend Class Grade2Settings
         BrailleFileTranslator = Nothing
         ' The placeholder text entry is a String, so it matches neither branch and leaves both
         ' translators Nothing, which disables the contracted-braille checkboxes.
-        If neu.GetType().Name = "GradeTwo" Then
+        If neu IsNot Nothing AndAlso neu.GetType().Name = "GradeTwo" Then
             MyActualTranslator = DirectCast(neu, GradeTwo)
         ElseIf TypeOf neu Is BrailleCoding.BrailleCodeObject Then
             BrailleFileTranslator = DirectCast(neu, BrailleCoding.BrailleCodeObject)
