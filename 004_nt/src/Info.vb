@@ -903,7 +903,7 @@ Namespace BrailleCoding
                 Next
 
                 If indexOfDef = -1 Then
-                    listbox.SelectedItem = New BrailleServices.languageItem(Config.CultureInfo.NativeName, Config.CultureInfo.TwoLetterISOLanguageName)
+                    listbox.SelectedIndex = languageList.IndexOf(New BrailleServices.languageItem(Config.CultureInfo.TwoLetterISOLanguageName, Config.CultureInfo.NativeName))
                 Else
                     listbox.SelectedIndex = indexOfDef
                 End If
