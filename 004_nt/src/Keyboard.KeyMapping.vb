@@ -80,7 +80,7 @@ Partial Class Keyboard
             Dim rules As New List(Of KmRule)
             If File.Exists(filename) Then
 
-                Dim sr As New StreamReader(filename)
+                Using sr As New StreamReader(filename)
 
                 If Not sr.EndOfStream Then sr.ReadLine()
 
@@ -89,7 +89,7 @@ Partial Class Keyboard
                     If tmp.op <> " " Then rules.Add(tmp)
                 End While
 
-                sr.Close()
+                End Using
 
             End If
 
@@ -186,7 +186,7 @@ Partial Class Keyboard
 
                 If KeyCategory = enKeyCategory.Thumbs Then
                     op = ":"
-                    Select Case str.Substring(2)
+                    Select Case If(str.Length > 2, str.Substring(2), "")
                         Case "lr" : thumbs = VarioLib.KeyMapping.ThumbKeyMap.LeftRight
                         Case "rl" : thumbs = VarioLib.KeyMapping.ThumbKeyMap.RightLeft
                         Case "ll" : thumbs = VarioLib.KeyMapping.ThumbKeyMap.LeftLeft
@@ -200,7 +200,7 @@ Partial Class Keyboard
                     op = str.Chars(indexOfOp)
 
                     ' Digit 0 is 1 << 9 and digit n is 1 << (n - 1). Digits 7, 8, 9 and 0 set bits
-                    ' above 63, so a left side using them never matches the 64-entry table.
+                    ' above 63, so a rule using them is dropped below.
                     Dim KeyValue As Integer() = {1 << 9, 1 << 0, 1 << 1, 1 << 2, 1 << 3, 1 << 4, 1 << 5, 1 << 6, 1 << 7, 1 << 8}
 
                     For i As Integer = 1 To indexOfOp - 1
@@ -217,7 +217,7 @@ Partial Class Keyboard
                         End If
                     Next
 
-                    If KeyCategory = enKeyCategory.Braille Then
+                    If KeyCategory = enKeyCategory.Display Then
                         Const mask As Integer = (1 << 6) - 1
                         If (left <= 0 Or left > mask) Or (right < 0 Or right > mask) Then
                             op = " "

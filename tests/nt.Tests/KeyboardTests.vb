@@ -88,7 +88,7 @@ Public Class KeyboardTests
     Public Sub KeyboardSettingsAreSavedAndUsedAfterARestart()
         Dim dir As String = nt.Strings.Pathes.Localize(-1) & "\KeyMapping"
         IO.Directory.CreateDirectory(dir)
-        IO.File.WriteAllLines(dir & "\swap.km", {"thumbs swapped", "t:rl"})
+        IO.File.WriteAllLines(dir & "\swap.km", {"thumbs swapped", "t:rl", "t", "d1:7"})   ' the last two are no rules
         Try
             UI(Sub()
                    Dim f As New nt.KeyboardSettings
@@ -106,6 +106,10 @@ Public Class KeyboardTests
             nt.Keyboard.KeyMapping.init(nt.Keyboard.settings.KeyMapping)
             Assert.False(nt.Keyboard.settings.SpeedInput Or nt.Keyboard.settings.B7_IsBackspace Or nt.Keyboard.settings.B8_IsCarriageReturn)
             Assert.Equal(VarioLib.KeyMapping.ThumbKeyMap.RightLeft, VarioLib.KeyMapping.ThumbKeyMapping)
+            Assert.Equal(1, Received(nt.NT_keys.D1, Sub()
+                                                        Assert.True(VarioLib.VarioUltraInputEx.Input("D1"))
+                                                        Pump(400)
+                                                    End Sub))
         Finally
             IO.File.Delete(dir & "\swap.km")
             VarioLib.KeyMapping.ThumbKeyMapping = VarioLib.KeyMapping.ThumbKeyMap.LeftRight
