@@ -101,7 +101,12 @@ Partial Public Class Keyboard
         End Sub
 
         Friend Shared Sub SendKeystroke(ByVal e As clsPS2Keys)
-            send_new_PS2data(e)
+            If WaitingKeystrokes.Count = 0 Then
+                send_new_PS2data(e)
+            Else
+                WaitingKeystrokes.Add(e)
+                KeystrokeTimer.Enabled = True
+            End If
         End Sub
 
         Private Shared Sub send_new_iedata(ByVal ie_data As clsDeviceKeys)
