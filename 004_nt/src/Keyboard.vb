@@ -507,6 +507,7 @@ Partial Public Class Keyboard
         ' IsMakeCode.
         Dim capslock As Boolean = (KeyType And 1) = 0
         Dim lastPS2Key As clsPS2Keys = Nothing
+        Dim rawVirtualKey As Integer = VirtualKey
 
         ' The same press repeated within 100 ms is dropped as a duplicate.
         If VirtualKey = lastVirtualKey AndAlso KeyType = lastKeyType AndAlso _
@@ -569,7 +570,7 @@ Partial Public Class Keyboard
         End If
 
         ' Duplicate detection state is updated only after dispatch.
-        lastVirtualKey = VirtualKey
+        lastVirtualKey = rawVirtualKey
         lastKeyType = KeyType
         lastTickCount = System.Environment.TickCount
         RaiseEvent On_PS2Key_Postprocess(lastPS2Key, VirtualKey, KeyType, Character, EatKey)
