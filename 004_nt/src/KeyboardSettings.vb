@@ -270,9 +270,9 @@ Friend Class KeyboardSettings
         Me.TB_AutoRepeatInitialDelay.Enabled = enable
         Me.TB_AutoRepeatRate.Enabled = enable
 
-        ' This overrides the Config-based enabled state set in MyNew whenever controls are
-        ' refilled or the checkbox changes.
-        Me.BT_OneHandSettings.Enabled = Me.CB_OneHand.Checked
+        ' This combines the Config-based enabled state set in MyNew with the checkbox whenever
+        ' controls are refilled or the checkbox changes.
+        Me.BT_OneHandSettings.Enabled = Me.CB_OneHand.Checked AndAlso Config.OneHandMode_Enable
 
         ' Key mapping can only be chosen when there is more than one mapping to pick from.
         Me.LB_KeyMapping.Enabled = (Me.LB_KeyMapping.Items.Count > 1)
