@@ -268,6 +268,7 @@ Public Class Loader
             End If
         Catch ex As Exception
             'nothing we can do
+            err_file.write("CallLoader: " & fullName & ": " & ex.ToString(), False)
         End Try
     End Sub
 
