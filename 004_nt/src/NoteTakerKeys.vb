@@ -49,7 +49,7 @@ Class NoteTakerKeys
             TestFirstKey(TimeStamp, False)
             keys_pressed = keys_pressed Or NT_keys.Phantom
         Else
-            keys_released = keys_released Or NT_keys.Phantom
+            keys_released = keys_released Or (keys_pressed And NT_keys.Phantom)
             TestAllReleased(TimeStamp)
         End If
         update_keys_act()
