@@ -32,6 +32,14 @@ Public Class CEMsgQueue
         Return Win32Api.WriteMsgQueue(Q, b2, b2.Length, 2000, 0)
     End Function
 
+    '########################################
+    ' Close Message Queue
+    Public Sub Close()
+        If Q.ToInt32 = 0 Then Exit Sub
+        Win32Api.CloseMsgQueue(Q)
+        Q = IntPtr.Zero
+    End Sub
+
     Private Class Win32Api
 
         <StructLayout(LayoutKind.Sequential)> _
@@ -98,6 +106,7 @@ Public Class CertificateMsg
             Else
                 CEMsgq.Send("cancel")
             End If
+            CEMsgq.Close()
         End If
     End Sub
 End Class
