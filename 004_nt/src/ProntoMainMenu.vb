@@ -1272,14 +1272,23 @@ Friend Class ProntoMainMenu
                 Loop While System.IO.File.Exists(filename)
 
                 Dim fs As New System.IO.FileStream(filename, System.IO.FileMode.Append)
-                Dim sw As New System.IO.StreamWriter(fs, System.Text.Encoding.Unicode)
-                sw.Write("WriteProtectionTest".ToCharArray)
-                sw.Close()
-                fs.Close()
+                Try
+                    Dim sw As New System.IO.StreamWriter(fs, System.Text.Encoding.Unicode)
+                    sw.Write("WriteProtectionTest".ToCharArray)
+                    sw.Close()
+                Finally
+                    fs.Close()
+                End Try
 
                 System.IO.File.Delete(filename)
                 Return False
             Catch ex As System.Exception
+                Try
+                    If filename <> "" AndAlso System.IO.File.Exists(filename) Then
+                        System.IO.File.Delete(filename)
+                    End If
+                Catch
+                End Try
             End Try
 
             Return True
