@@ -102,9 +102,8 @@ Public Class LookupWord
         Dim reader As XmlTextReader
 
         Try
-            ' OpenOrCreate creates a missing file empty. Reading it then fails inside the inner
-            ' Try, and the lists stay empty.
-            reader = New XmlTextReader(IO.File.Open(fname, FileMode.OpenOrCreate))
+            ' A missing file makes the open fail, and the error is logged below.
+            reader = New XmlTextReader(IO.File.Open(fname, FileMode.Open, FileAccess.Read, FileShare.Read))
             reader.WhitespaceHandling = WhitespaceHandling.All
             StartTag = "" : EndTag = "" : ItemTag = ""
             names.Clear()
