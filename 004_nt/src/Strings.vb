@@ -567,7 +567,7 @@ Public Class Strings
     Public Shared Function ConvertToArray(ByVal str As String, ByVal mincnt As Integer, ByVal defaultstr As String) As String()
 
         Dim strArray() As String = str.Split(",;".ToCharArray)
-        If strArray.Length < 4 Then
+        If strArray.Length < mincnt Then
             strArray = defaultstr.Split(",;".ToCharArray)
         End If
         Return strArray
