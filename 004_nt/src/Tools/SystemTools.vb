@@ -11,8 +11,11 @@ Public Class Registry
     Public Shared Sub DeleteSubKey(ByVal path As String, ByVal key As String)
         Try
             Dim RegKey As RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(path, True)
-            RegKey.DeleteSubKeyTree(key)
-            RegKey.Close()
+            Try
+                RegKey.DeleteSubKeyTree(key)
+            Finally
+                RegKey.Close()
+            End Try
         Catch ex As Exception
         End Try
     End Sub
