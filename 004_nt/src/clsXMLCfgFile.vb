@@ -238,6 +238,7 @@ Friend Class clsXMLCfgFile
         Dim wr As XmlTextWriter
 
         wr = New XmlTextWriter(fname, System.Text.Encoding.Unicode)
+        Try
         wr.IndentChar = " "c
         wr.Indentation = 2
         wr.Formatting = Formatting.Indented
@@ -275,7 +276,9 @@ Friend Class clsXMLCfgFile
         End If
         wr.WriteEndElement()
 
-        wr.Close()
+        Finally
+            wr.Close()
+        End Try
         Return ret_val
     End Function
 
@@ -453,7 +456,7 @@ Friend Class clsXMLCfgFile
             retValue = True
         Next
 
-        NeedSave = retValue
+        NeedSave = NeedSave OrElse retValue
         Return retValue
     End Function
 
@@ -594,7 +597,7 @@ Friend Class clsLocalTexts
                             Exit While
                         End If
 
-                        pos += 1
+                        pos += 2
                     End While
 
                     add_item(pli.ref, pli.text)
