@@ -464,38 +464,38 @@ Public Class BrailleDisplayMode
         Dim addr_str As String = ""
         Try
             Using fs As FileStream = File.Open(ID_BDMAP, FileMode.Open)
-            Dim reader As XmlTextReader = New XmlTextReader(fs)
-            ' With no resolver, DTDs and external entities referenced by the file are not fetched.
-            reader.XmlResolver = Nothing
-            Dim set_region_as_found As Boolean = False
-            Dim set_channel_as_found As Boolean = False
-            While reader.Read
-                Select Case reader.NodeType
-                    Case XmlNodeType.Element
-                        If reader.Name = "BDM_DEVICE_MAP" Then
-                            set_region_as_found = True
-                        ElseIf set_region_as_found Then
-                            If reader.Name = searchID Then set_channel_as_found = True
-                        End If
+                Dim reader As XmlTextReader = New XmlTextReader(fs)
+                ' With no resolver, DTDs and external entities referenced by the file are not fetched.
+                reader.XmlResolver = Nothing
+                Dim set_region_as_found As Boolean = False
+                Dim set_channel_as_found As Boolean = False
+                While reader.Read
+                    Select Case reader.NodeType
+                        Case XmlNodeType.Element
+                            If reader.Name = "BDM_DEVICE_MAP" Then
+                                set_region_as_found = True
+                            ElseIf set_region_as_found Then
+                                If reader.Name = searchID Then set_channel_as_found = True
+                            End If
 
-                    Case XmlNodeType.Text
-                        ' Only the first text node inside the channel element is used, and reading
-                        ' stops there.
-                        If set_channel_as_found Then
-                            addr_str = reader.Value
-                            Exit While
-                        End If
+                        Case XmlNodeType.Text
+                            ' Only the first text node inside the channel element is used, and reading
+                            ' stops there.
+                            If set_channel_as_found Then
+                                addr_str = reader.Value
+                                Exit While
+                            End If
 
-                    Case XmlNodeType.EndElement
-                        If reader.Name = "BDM_DEVICE_MAP" Then
-                            set_region_as_found = False
-                        ElseIf reader.Name = searchID Then
-                            set_channel_as_found = False
-                        End If
-                End Select
-            End While
-            reader.Close()
-            fs.Close()
+                        Case XmlNodeType.EndElement
+                            If reader.Name = "BDM_DEVICE_MAP" Then
+                                set_region_as_found = False
+                            ElseIf reader.Name = searchID Then
+                                set_channel_as_found = False
+                            End If
+                    End Select
+                End While
+                reader.Close()
+                fs.Close()
             End Using
         Catch ex As Exception
 
@@ -506,34 +506,34 @@ Public Class BrailleDisplayMode
         Dim name As String = ""
         Try
             Using fs As FileStream = File.Open(ID_BT, FileMode.Open)
-            Dim reader As XmlTextReader = New XmlTextReader(fs)
-            reader.XmlResolver = Nothing
-            Dim set_region_as_found As Boolean = False
-            While reader.Read
-                Select Case reader.NodeType
-                    Case XmlNodeType.Element
-                        If reader.Name = "TRUSTED_DEVICES" Then
-                            set_region_as_found = True
-                        ElseIf set_region_as_found = True Then
-                            If reader.Name = "BTD" Then
-                                ' Addresses are compared as plain strings, so both files must
-                                ' write them in exactly the same form.
-                                If reader.GetAttribute("addr") = addr_str Then
-                                    name = reader.GetAttribute("name")
-                                    Exit While
+                Dim reader As XmlTextReader = New XmlTextReader(fs)
+                reader.XmlResolver = Nothing
+                Dim set_region_as_found As Boolean = False
+                While reader.Read
+                    Select Case reader.NodeType
+                        Case XmlNodeType.Element
+                            If reader.Name = "TRUSTED_DEVICES" Then
+                                set_region_as_found = True
+                            ElseIf set_region_as_found = True Then
+                                If reader.Name = "BTD" Then
+                                    ' Addresses are compared as plain strings, so both files must
+                                    ' write them in exactly the same form.
+                                    If reader.GetAttribute("addr") = addr_str Then
+                                        name = reader.GetAttribute("name")
+                                        Exit While
+                                    End If
                                 End If
                             End If
-                        End If
 
-                    Case XmlNodeType.EndElement
+                        Case XmlNodeType.EndElement
 
-                        If reader.Name = "TRUSTED_DEVICES" Then
-                            set_region_as_found = False
-                        End If
-                End Select
-            End While
-            reader.Close()
-            fs.Close()
+                            If reader.Name = "TRUSTED_DEVICES" Then
+                                set_region_as_found = False
+                            End If
+                    End Select
+                End While
+                reader.Close()
+                fs.Close()
             End Using
         Catch ex As Exception
         End Try
@@ -804,22 +804,22 @@ Public Class BrailleDisplayMode
                 dict = New Dictionary(Of Char, String)
                 ' Table files are read as UTF-16 (Encoding.Unicode).
                 Using r As New StreamReader(filename, System.Text.Encoding.Unicode)
-                Dim c As Char
-                While r.EndOfStream = False
-                    Dim hex As String = r.ReadLine()
-                    Dim ks As String = ""
-                    Select Case itemfromDefinition(hex, c, ks)
-                        Case 0
-                            ' Dictionary.Add throws on a second definition for the same character,
-                            ' so each character may appear only once per table.
-                            dict.Add(c, ks)
-                        ' Lines returning 1 (keystrokes with characters unknown to KeyName) and
-                        ' lines returning 2 (malformed) are both skipped.
-                        Case 1 ' Ignore comment, do nothing
+                    Dim c As Char
+                    While r.EndOfStream = False
+                        Dim hex As String = r.ReadLine()
+                        Dim ks As String = ""
+                        Select Case itemfromDefinition(hex, c, ks)
+                            Case 0
+                                ' Dictionary.Add throws on a second definition for the same character,
+                                ' so each character may appear only once per table.
+                                dict.Add(c, ks)
+                            ' Lines returning 1 (keystrokes with characters unknown to KeyName) and
+                            ' lines returning 2 (malformed) are both skipped.
+                            Case 1 ' Ignore comment, do nothing
 
-                    End Select
-                End While
-                r.Close()
+                        End Select
+                    End While
+                    r.Close()
                 End Using
                 Dim ph As String = "p"
                 ' A U+FFFD entry, if the table has one, supplies the keystrokes for characters

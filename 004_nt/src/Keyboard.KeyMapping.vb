@@ -82,12 +82,12 @@ Partial Class Keyboard
 
                 Using sr As New StreamReader(filename)
 
-                If Not sr.EndOfStream Then sr.ReadLine()
+                    If Not sr.EndOfStream Then sr.ReadLine()
 
-                While Not sr.EndOfStream
-                    Dim tmp As New KmRule(sr.ReadLine)
-                    If tmp.op <> " " Then rules.Add(tmp)
-                End While
+                    While Not sr.EndOfStream
+                        Dim tmp As New KmRule(sr.ReadLine)
+                        If tmp.op <> " " Then rules.Add(tmp)
+                    End While
 
                 End Using
 

@@ -239,42 +239,42 @@ Friend Class clsXMLCfgFile
 
         wr = New XmlTextWriter(fname, System.Text.Encoding.Unicode)
         Try
-        wr.IndentChar = " "c
-        wr.Indentation = 2
-        wr.Formatting = Formatting.Indented
-        wr.WriteStartDocument()
-        wr.WriteStartElement("configuration")
+            wr.IndentChar = " "c
+            wr.Indentation = 2
+            wr.Formatting = Formatting.Indented
+            wr.WriteStartDocument()
+            wr.WriteStartElement("configuration")
 
-        section = ""
+            section = ""
 
-        ' Keys without ">" and keys with a blank element name are never written, so they are
-        ' lost on the next save.
-        For Each kv In dict
-            ret_val = kv.Key.IndexOf(">"c)
-            If ret_val >= 0 Then
-                sektion_name = kv.Key.Substring(0, ret_val)
-                elem_name = kv.Key.Substring(ret_val + 1)
-                If (String.IsNullOrEmpty(elem_name.Trim())) Then Continue For
-                ' Closes the previous section before opening a new one. A section whose keys
-                ' are not next to each other would be written twice.
-                If sektion_name <> section Then
-                    If section <> "" Then
-                        wr.WriteEndElement()
-                        section = ""
+            ' Keys without ">" and keys with a blank element name are never written, so they are
+            ' lost on the next save.
+            For Each kv In dict
+                ret_val = kv.Key.IndexOf(">"c)
+                If ret_val >= 0 Then
+                    sektion_name = kv.Key.Substring(0, ret_val)
+                    elem_name = kv.Key.Substring(ret_val + 1)
+                    If (String.IsNullOrEmpty(elem_name.Trim())) Then Continue For
+                    ' Closes the previous section before opening a new one. A section whose keys
+                    ' are not next to each other would be written twice.
+                    If sektion_name <> section Then
+                        If section <> "" Then
+                            wr.WriteEndElement()
+                            section = ""
+                        End If
+
+                        wr.WriteStartElement(sektion_name)
+                        section = sektion_name
                     End If
+                    wr.WriteElementString(elem_name, kv.Value)
 
-                    wr.WriteStartElement(sektion_name)
-                    section = sektion_name
                 End If
-                wr.WriteElementString(elem_name, kv.Value)
-
+            Next
+            If (section <> "") Then
+                ' Close the last open section
+                wr.WriteEndElement()
             End If
-        Next
-        If (section <> "") Then
-            ' Close the last open section
             wr.WriteEndElement()
-        End If
-        wr.WriteEndElement()
 
         Finally
             wr.Close()
