@@ -880,9 +880,8 @@ Public Class FileManager
 
     ''' <summary>
     ''' Prefix test of the folder path plus a separator against the target path, which ends with a
-    ''' separator. Pasting folder \X\A
-    ''' into \X\A\ or \X\A\Sub\ is refused, while pasting it into \X\ is allowed. Virtual items and
-    ''' files are not checked.
+    ''' separator. Pasting folder \X\A into \X\A\ or \X\A\Sub\ is refused, while pasting it into \X\
+    ''' or \X\AB\ is allowed. Virtual items and files are not checked.
     ''' </summary>
     Private Function CutCopyList_IsPathInsideFolder(ByVal path As String) As Boolean
         For Each fp As clsFileProps In CutCopyList
