@@ -495,7 +495,6 @@ Public Class BrailleDisplayMode
                     End Select
                 End While
                 reader.Close()
-                fs.Close()
             End Using
         Catch ex As Exception
 
@@ -533,7 +532,6 @@ Public Class BrailleDisplayMode
                     End Select
                 End While
                 reader.Close()
-                fs.Close()
             End Using
         Catch ex As Exception
         End Try
@@ -819,7 +817,6 @@ Public Class BrailleDisplayMode
 
                         End Select
                     End While
-                    r.Close()
                 End Using
                 Dim ph As String = "p"
                 ' A U+FFFD entry, if the table has one, supplies the keystrokes for characters
