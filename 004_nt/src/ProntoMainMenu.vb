@@ -1284,7 +1284,7 @@ Friend Class ProntoMainMenu
                 Return False
             Catch ex As System.Exception
                 Try
-                    If filename <> "" AndAlso System.IO.File.Exists(filename) Then
+                    If System.IO.File.Exists(filename) Then
                         System.IO.File.Delete(filename)
                     End If
                 Catch
