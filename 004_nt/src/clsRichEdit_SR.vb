@@ -1320,9 +1320,11 @@ nokey:
 
     Private Sub overwrite_char(ByVal c As Char)
         'without update and sounds
+        ' Only a character put at a line end or the text end makes the text longer.
+        Dim LenOld As Int32 = length
         Select Case RichTextBox.Overwrite_Text(curpos, c)
             Case RichEdError.ok
-                update_rel_pointers(cursor, 1)
+                update_rel_pointers(cursor, length - LenOld)
                 cursor = cursor + 1
             Case RichEdError.isReadOnly
                 StandardDialogs.MsgBox.ShowHint(Editor.str.Sp_FileIsReadonly, StandardDialogs.MsgBox.enHintType.hint)

@@ -182,12 +182,15 @@ Public Class EditorTests
         Key(Keys.Control Or Keys.Left)
         Type("two ")
         Assert.Equal("one two three", Text)
+        ed.MI_SetBookmark.PerformClick()
         ed.MI_InputModeOverwrite.PerformClick()
         Key(Keys.Home)
         Type("ON")
         ed.MI_InputModeInsert.PerformClick()
         Key(Keys.Back)
         Assert.Equal("Oe two three", Text)
+        ed.MI_JumpBookmark.PerformClick()
+        Assert.Equal(7, TB.cursor)                  ' still on "three": overwriting keeps the length
     End Sub
 
     <Fact>
