@@ -174,10 +174,10 @@ Public Class AlarmEdit
     Dim newsoundfile As String = TB_SoundFile.Text
     Dim newsoundext As String = Nothing
     newsoundext = nt.Strings.Pathes.get_ext(newsoundfile).ToLower
-    ' The file must exist and have a wav or mp3 extension, whatever CB_SoundOn says. The extension
+    ' With sound on, the file must exist and have a wav or mp3 extension. The extension
     ' is compared in lower case, so "Ring.WAV" gives "wav" and passes.
-    If Not File.Exists(newsoundfile) OrElse _
-        (newsoundext <> "wav" AndAlso newsoundext <> "mp3") Then
+    If CB_SoundOn.Checked AndAlso (Not File.Exists(newsoundfile) OrElse _
+        (newsoundext <> "wav" AndAlso newsoundext <> "mp3")) Then
       Return 4
     End If
 

@@ -140,7 +140,11 @@ Public Class ValdeRoTests
         Ctl(ed, "TB_Time").Text = "07:00" : For Each d As String In {"Su", "Mo", "Tu", "We", "Th", "Fr", "Sa"} : CType(Ctl(ed, "CB_" & d), CheckBox).Checked = False : Next
         Assert.Equal(3, CInt(Member(ed, "read_lines")))
         day.Checked = True : Ctl(ed, "TB_SoundFile").Text = nt.Strings.Pathes.Beep & "\test.txt"
+        Dim sound As CheckBox = CType(Ctl(ed, "CB_SoundOn"), CheckBox)
+        sound.Checked = True
         Assert.Equal(4, CInt(Member(ed, "read_lines")))
+        sound.Checked = False : Ctl(ed, "TB_SoundFile").Text = ""     ' no sound: no file is needed
+        Assert.Equal(0, CInt(Member(ed, "read_lines")))
         Member(ed, "BtCancel_Click", Nothing, EventArgs.Empty)
     End Sub
 
