@@ -121,7 +121,7 @@ Friend Class clsGrade2Translator
         ' Matching is exact and case-sensitive. No match leaves ActualTranslator unchanged.
         If AvailableTranslators Is Nothing Then Return
         For Each translator As GradeTwo In AvailableTranslators
-            If translator.Name = EditorSettings.Translator Then
+            If translator.Name = name Then
                 ActualTranslator = translator
                 Exit For
             End If
